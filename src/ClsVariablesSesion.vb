@@ -134,7 +134,7 @@ Public Class ClsVariablesSesion
             ' and retries on the next read.
             If Me._lstPuntosInteres Is Nothing AndAlso Not Me.EquipoVehiculo Is Nothing Then
                 Me._lstPuntosInteres = New List(Of punto_interes)
-                Me._lstPuntosInteres = punto_interes.FillListByEntidad(Me.EquipoVehiculo.Vehiculo().entidad_id, Me.getConn)
+                Me._lstPuntosInteres = punto_interes.FillListByEntidad(Me.EquipoVehiculo.Vehiculo().cliente_id, Me.getConn)
             End If
 
             Return Me._lstPuntosInteres

@@ -160,7 +160,7 @@ Public Class agenda_punto
         Dim Id As New MySqlParameter
         Dim Tr As MySqlTransaction
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             ' With no caller transaction the method opens, commits and rolls back its own.
             ' With one passed in, it only runs the statement inside it, and the caller decides
             ' on commit or rollback.
@@ -210,7 +210,7 @@ Public Class agenda_punto
         Dim Id As New MySqlParameter
         Dim Tr As MySqlTransaction
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tr = _Conexion.BeginTransaction()
             Else
@@ -253,7 +253,7 @@ Public Class agenda_punto
         Dim Id As New MySqlParameter
         Dim Tr As MySqlTransaction
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tr = _Conexion.BeginTransaction()
             Else
@@ -299,7 +299,7 @@ Public Class agenda_punto
         Dim Id As New MySqlParameter
         Dim Tr As MySqlTransaction
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tr = _Conexion.BeginTransaction()
             Else

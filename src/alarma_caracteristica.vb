@@ -198,7 +198,7 @@ Public Class alarma_caracteristica
         Dim pm As New MySqlParameter
         Dim tr As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -260,7 +260,7 @@ Public Class alarma_caracteristica
         Dim pm As New MySqlParameter
         Dim tr As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -318,7 +318,7 @@ Public Class alarma_caracteristica
         Dim pm As New MySqlParameter
         Dim tr As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -385,7 +385,7 @@ Public Class alarma_caracteristica
         Dim pm As New MySqlParameter
         Dim tr As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -228,7 +228,7 @@ Public Class alarma_zona
     Dim _Param As New MySqlParameter
     Dim _Transaccion As MySqlTransaction
     Using _Command As New MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State <> ConnectionState.Open Then
         _Conexion.Open()
       End If
       If _tran Is Nothing Then
@@ -287,7 +287,7 @@ Public Class alarma_zona
     Dim _Param As New MySqlParameter
     Dim _Transaccion As MySqlTransaction
     Using _Command As New MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State <> ConnectionState.Open Then
         _Conexion.Open()
       End If
       If _tran Is Nothing Then
@@ -345,7 +345,7 @@ Public Class alarma_zona
     Dim _Param As New MySqlParameter
     Dim _Transaccion As MySqlTransaction
     Using _Command As New MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State <> ConnectionState.Open Then
         _Conexion.Open()
       End If
       If _tran Is Nothing Then
@@ -408,7 +408,7 @@ Public Class alarma_zona
     Dim _Param As New MySqlParameter
     Dim _Transaccion As MySqlTransaction
     Using _Command As New MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State <> ConnectionState.Open Then
         _Conexion.Open()
       End If
       If _tran Is Nothing Then

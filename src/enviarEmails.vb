@@ -135,7 +135,7 @@ Public Class enviarEmails
     End Sub
 
     ''' <summary>
-    ''' Uses the first alarm of the history entry and the first contact of each of its alerts.
+    ''' Uses the alarm of the history entry and the contact of each of its alerts.
     ''' </summary>
     Public Function EnviarAlarma(ByVal ah As alarma_historial) As Boolean
         Dim TipoAccion As String = ""
@@ -143,17 +143,17 @@ Public Class enviarEmails
         Dim Detalle As String = ""
 
 
-        Dim VehiculoMarca = ah.get_Alarma(0).Vehiculo.marca
+        Dim VehiculoMarca = ah.Alarma.Equipo_vehiculo.Vehiculo.marca
 
-        Dim VehiculoPatente = ah.get_Alarma(0).Vehiculo.chapa
+        Dim VehiculoPatente = ah.Alarma.Equipo_vehiculo.Vehiculo.chapa
 
         Detalle = ""
         Dim Msg As String = ""
         Msg += "Alarma Alrero " & vbNewLine
         Msg += "Vehiculo: " & VehiculoMarca & " - Patente: " & VehiculoPatente & " " + vbNewLine
-        Msg += "Descripcion: " + ah.get_Alarma(0).descripcion + vbNewLine
-        Msg += "Mensaje: " + ah.get_Alarma(0).mensaje + vbNewLine + vbNewLine
-        Msg += "Detalle: " + ah.detalleExtra + vbNewLine
+        Msg += "Descripcion: " + ah.Alarma.descripcion + vbNewLine
+        Msg += "Mensaje: " + ah.Alarma.mensaje + vbNewLine + vbNewLine
+        Msg += "Detalle: " + ah.Alarma.detalleExtra + vbNewLine
         Msg += "Hora:" + ah.fechahora.TimeOfDay.ToString + vbNewLine
         Msg += "Fecha:" + ah.fechahora.Date.ToShortDateString + vbNewLine
         ' distancia is in meters, e.g. 123456 becomes "123.46 Km."
@@ -162,10 +162,10 @@ Public Class enviarEmails
         Msg += "Ubicacion: https://maps.google.com.ar/maps?q=" + ah.punto.lat2string + "," + ah.punto.lng2string + vbNewLine
         Msg += vbNewLine + "ALRERO - Informe de Alarma" + vbNewLine
         Me.cuerpo = Msg
-        Me.asunto = "[ALERTA - " + ah.get_Alarma(0).get_Caracteristica(0).nombre.ToUpper + "] " + ah.asuntoExtra
+        Me.asunto = "[ALERTA - " + ah.Alarma.Caracteristica.nombre.ToUpper + "] " + ah.Alarma.asuntoExtra
 
-        For Each a As alerta In ah.get_Alarma(0).get_lstAlerta
-            Me.lst_Para.Add(a.get_Contacto(0).mail)
+        For Each a As alerta In ah.Alarma.lstAlerta
+            Me.lst_Para.Add(a.Contacto.mail)
         Next
 
         ' Only exceptions raised before the send reach this Catch, such as a malformed address in

@@ -143,7 +143,7 @@ Public Class equipo
         Dim oParam As New MySqlParameter
         Dim vTrans As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then vTrans = _Conexion.BeginTransaction Else vTrans = _tran
             cmd.Transaction = vTrans
             cmd.Connection = _Conexion
@@ -178,7 +178,7 @@ Public Class equipo
         Dim oParam As New MySqlParameter
         Dim vTrans As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then vTrans = _Conexion.BeginTransaction Else vTrans = _tran
             cmd.Transaction = vTrans
             cmd.Connection = _Conexion
@@ -209,7 +209,7 @@ Public Class equipo
         Dim oParam As New MySqlParameter
         Dim vTrans As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then vTrans = _Conexion.BeginTransaction Else vTrans = _tran
             cmd.Transaction = vTrans
             cmd.Connection = _Conexion
@@ -247,7 +247,7 @@ Public Class equipo
         Dim oParam As New MySqlParameter
         Dim vTrans As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then vTrans = _Conexion.BeginTransaction Else vTrans = _tran
             cmd.Transaction = vTrans
             cmd.Connection = _Conexion

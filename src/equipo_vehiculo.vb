@@ -364,15 +364,14 @@ Public Class equipo_vehiculo
         End Using
     End Sub
     ''' <summary>
-    ''' Adds a new row and copies the generated key into id. Without _tran, _Conexion must already
-    ''' be open for its own transaction to begin. With _tran, nothing is rolled back here on
-    ''' failure, so the caller must roll back.
+    ''' Adds a new row and copies the generated key into id. A closed _Conexion is opened first.
+    ''' With _tran, nothing is rolled back here on failure, so the caller must roll back.
     ''' </summary>
     Public Function Insert(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Dim mParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Trans As MySql.Data.MySqlClient.MySqlTransaction
         Using myCmd As New MySql.Data.MySqlClient.MySqlCommand
-            If (_Conexion Is Nothing) Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' si no me pasan transaccion creo una nueva y me hago cargo de commit y rollback
@@ -437,7 +436,7 @@ Public Class equipo_vehiculo
         Dim mParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Trans As MySql.Data.MySqlClient.MySqlTransaction
         Using myCmd As New MySql.Data.MySqlClient.MySqlCommand
-            If (_Conexion Is Nothing) Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' si no me pasan transaccion creo una nueva y me hago cargo de commit y rollback
@@ -497,7 +496,7 @@ Public Class equipo_vehiculo
         Dim mParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Trans As MySql.Data.MySqlClient.MySqlTransaction
         Using myCmd As New MySql.Data.MySqlClient.MySqlCommand
-            If (_Conexion Is Nothing) Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' si no me pasan transaccion creo una nueva y me hago cargo de commit y rollback
@@ -569,7 +568,7 @@ Public Class equipo_vehiculo
         Dim mParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Trans As MySql.Data.MySqlClient.MySqlTransaction
         Using myCmd As New MySql.Data.MySqlClient.MySqlCommand
-            If (_Conexion Is Nothing) Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' si no me pasan transaccion creo una nueva y me hago cargo de commit y rollback

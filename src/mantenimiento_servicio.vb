@@ -399,12 +399,11 @@ Public Class mantenimiento_servicio
 
 		Using cmd As New MySqlCommand
 
-			If _Conexion Is Nothing Then
+			If _Conexion.State <> ConnectionState.Open Then
 				_Conexion.Open()
 			End If
 			' When no transaction is passed in, this method opens its own transaction and commits
 			' or rolls it back. When the caller passes one in, the caller must commit.
-			' BeginTransaction needs the connection to be open already.
 			If _tran Is Nothing Then
 				tran = _Conexion.BeginTransaction
 			Else
@@ -518,7 +517,7 @@ Public Class mantenimiento_servicio
 
 		Using cmd As New MySqlCommand
 
-			If _Conexion Is Nothing Then
+			If _Conexion.State <> ConnectionState.Open Then
 				_Conexion.Open()
 			End If
 			If _tran Is Nothing Then
@@ -628,7 +627,7 @@ Public Class mantenimiento_servicio
 
 		Using cmd As New MySqlCommand
 
-			If _Conexion Is Nothing Then
+			If _Conexion.State <> ConnectionState.Open Then
 				_Conexion.Open()
 			End If
 			If _tran Is Nothing Then
@@ -747,7 +746,7 @@ Public Class mantenimiento_servicio
 
 		Using cmd As New MySqlCommand
 
-			If _Conexion Is Nothing Then
+			If _Conexion.State <> ConnectionState.Open Then
 				_Conexion.Open()
 			End If
 			If _tran Is Nothing Then

@@ -159,7 +159,7 @@ Public Class sf_guard_user_permission
         Dim Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             ' Without a caller's transaction the method opens its own and commits it or rolls it
             ' back. With one, it does neither, and the caller decides. BeginTransaction needs an
             ' open connection.
@@ -191,7 +191,7 @@ Public Class sf_guard_user_permission
         Dim Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             Comm.Transaction = Tran
             Comm.Connection = _Conexion
@@ -220,7 +220,7 @@ Public Class sf_guard_user_permission
         Dim Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             Comm.Transaction = Tran
             Comm.Connection = _Conexion
@@ -250,7 +250,7 @@ Public Class sf_guard_user_permission
         Dim Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             Comm.Transaction = Tran
             Comm.Connection = _Conexion

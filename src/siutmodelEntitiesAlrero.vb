@@ -459,11 +459,10 @@ Public Class alerta
 
     Private _contacto As contacto
     ''' <summary>
-    ''' The default property, so alerta(conn) returns the contact. conn is used only on the first
-    ''' access, when the contact is loaded. After that, the cached object is returned whatever
-    ''' connection is passed.
+    ''' The contact of this alert. conn is used only on the first access, when the contact is
+    ''' loaded. After that, the cached object is returned whatever connection is passed.
     ''' </summary>
-    Default Property Contacto(Optional ByVal conn As MySql.Data.MySqlClient.MySqlConnection = Nothing) As contacto
+    Property Contacto(Optional ByVal conn As MySql.Data.MySqlClient.MySqlConnection = Nothing) As contacto
         Get
             If _contacto Is Nothing Then
                 _contacto = New contacto()

@@ -556,7 +556,7 @@ Public Class vehiculo
       Dim _Parametro As New MySqlParameter
       Dim _Transaccion As MySqlTransaction
       Using _Comando As New MySqlCommand()
-         If _Conexion Is Nothing Then _Conexion.Open()
+         If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
          ' When no transaction is passed in, this method owns one: it begins it here, then commits
          ' or rolls it back itself. When the caller passes one in, the caller must commit or roll
          ' back.
@@ -629,7 +629,7 @@ Public Class vehiculo
       Dim _Parametro As New MySqlParameter
       Dim _Transaccion As MySqlTransaction
       Using _Comando As New MySqlCommand()
-         If _Conexion Is Nothing Then _Conexion.Open()
+         If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
          If _tran Is Nothing Then
             _Transaccion = _Conexion.BeginTransaction()
          Else
@@ -687,7 +687,7 @@ Public Class vehiculo
       Dim _Parametro As New MySqlParameter
       Dim _Transaccion As MySqlTransaction
       Using _Comando As New MySqlCommand()
-         If _Conexion Is Nothing Then _Conexion.Open()
+         If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
          If _tran Is Nothing Then
             _Transaccion = _Conexion.BeginTransaction()
          Else
@@ -753,7 +753,7 @@ Public Class vehiculo
       Dim _Parametro As New MySqlParameter
       Dim _Transaccion As MySqlTransaction
       Using _Comando As New MySqlCommand()
-         If _Conexion Is Nothing Then _Conexion.Open()
+         If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
          If _tran Is Nothing Then
             _Transaccion = _Conexion.BeginTransaction()
          Else

@@ -196,7 +196,7 @@ Public Class vehiculo_icono
     Dim _param As New MySqlParameter()
     Dim tran As MySqlTransaction
     Using _cmd As New MySqlCommand()
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then
         tran = _Conexion.BeginTransaction()
       Else
@@ -227,7 +227,7 @@ Public Class vehiculo_icono
     Dim _param As New MySqlParameter()
     Dim tran As MySqlTransaction
     Using _cmd As New MySqlCommand()
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then
         tran = _Conexion.BeginTransaction()
       Else
@@ -254,7 +254,7 @@ Public Class vehiculo_icono
     Dim _param As New MySqlParameter()
     Dim tran As MySqlTransaction
     Using _cmd As New MySqlCommand()
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then
         tran = _Conexion.BeginTransaction()
       Else
@@ -285,7 +285,7 @@ Public Class vehiculo_icono
     Dim _param As New MySqlParameter()
     Dim tran As MySqlTransaction
     Using _cmd As New MySqlCommand()
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then
         tran = _Conexion.BeginTransaction()
       Else

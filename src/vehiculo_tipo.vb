@@ -184,7 +184,7 @@ Public Class vehiculo_tipo
     Dim _param As New MySqlParameter()
     Dim tran As MySqlTransaction
     Using _cmd As New MySqlCommand()
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then
         tran = _Conexion.BeginTransaction()
       Else
@@ -220,7 +220,7 @@ Public Class vehiculo_tipo
     Dim _param As New MySqlParameter()
     Dim tran As MySqlTransaction
     Using _cmd As New MySqlCommand()
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then
         tran = _Conexion.BeginTransaction()
       Else
@@ -255,7 +255,7 @@ Public Class vehiculo_tipo
     Dim _param As New MySqlParameter()
     Dim tran As MySqlTransaction
     Using _cmd As New MySqlCommand()
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then
         tran = _Conexion.BeginTransaction()
       Else
@@ -299,7 +299,7 @@ Public Class vehiculo_tipo
     Dim _param As New MySqlParameter()
     Dim tran As MySqlTransaction
     Using _cmd As New MySqlCommand()
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then
         tran = _Conexion.BeginTransaction()
       Else
