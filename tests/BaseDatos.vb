@@ -23,6 +23,17 @@ Public Class BaseDatos
     End Property
 
     ''' <summary>
+    ''' Runs one statement on the session connection and returns the key it generated, for rows
+    ''' that no class of the library writes (localidad).
+    ''' </summary>
+    Public Function Ejecutar(ByVal Sql As String) As Integer
+        Using cmd As New MySqlCommand(Sql, Conn)
+            cmd.ExecuteNonQuery()
+            Return CInt(cmd.LastInsertedId)
+        End Using
+    End Function
+
+    ''' <summary>
     ''' The plain values of an object (numbers, text, dates), one "name=value" a property, so that two
     ''' rows compare in one Assert.Equal.
     ''' </summary>
@@ -36,6 +47,31 @@ Public Class BaseDatos
         Next
         Return String.Join("|", l)
     End Function
+
+    ''' <summary>
+    ''' A new object of O's class, filled by its method Llenar (a FillBy… that takes the id) with
+    ''' O's id.
+    ''' </summary>
+    Public Function Leido(ByVal O As Object, ByVal Llenar As String) As Object
+        Dim x = Activator.CreateInstance(O.GetType)
+        CallByName(x, Llenar, CallType.Method, CInt(O.id), Conn)
+        Return x
+    End Function
+
+    ''' <summary>
+    ''' Takes O, already inserted, through the other writes of its class: it reads back equal with
+    ''' Llenar, Update and then InsertUpdate after Cambiar(1) and Cambiar(2) read back changed, and
+    ''' after Delete Llenar finds nothing.
+    ''' </summary>
+    Public Sub Escrituras(ByVal O As Object, ByVal Llenar As String, ByVal Cambiar As Action(Of Integer))
+        Assert.Equal(Campos(O), Campos(Leido(O, Llenar)))
+        Cambiar(1) : O.Update(Conn)
+        Assert.Equal(Campos(O), Campos(Leido(O, Llenar)))
+        Cambiar(2) : O.InsertUpdate(Conn)
+        Assert.Equal(Campos(O), Campos(Leido(O, Llenar)))
+        O.Delete(Conn)
+        Assert.NotEqual(Campos(O), Campos(Leido(O, Llenar)))
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ClsVariablesSesion.Instancia.getConn.Close()
