@@ -424,7 +424,8 @@ Public Class equipo_comandos
             Dim _Lista As New List(Of equipo_comandos)
             With _MyCom
                 .CommandText = "SELECT " & CAMPOS & " FROM equipo_comandos e" & vbCrLf
-
+                .CommandText += "WHERE equipo_id = ?equipo_id AND procesado IS NULL"
+                .Parameters.AddWithValue("?equipo_id", equipo_id)
                 .Connection = _Conexion
                 Dim _MyDat As New MySqlDataAdapter(_MyCom)
                 Dim _Dt As New DataTable

@@ -122,10 +122,19 @@ Public Class vehiculo
       Dim resultado As Decimal
       Using _Comando As New MySqlCommand()
          With _Comando
+            ' historial.distancia is the odometer in metres, kept as text, so it is cast to compare
+            ' as a number.
+            .CommandText = "SELECT (MAX(CAST(h.distancia AS DECIMAL(20,3))) - MIN(CAST(h.distancia AS DECIMAL(20,3)))) / 1000 AS km FROM historial h" & vbCrLf
+            .CommandText &= "JOIN equipo_vehiculo ev ON ev.id=h.equipo_vehiculo_id" & vbCrLf
+            .CommandText &= "WHERE ev.vehiculo_id=?vehiculo_id AND h.fechahora BETWEEN ?desde AND ?hasta"
+            .Parameters.AddWithValue("?vehiculo_id", vehiculoId)
+            .Parameters.AddWithValue("?desde", desde)
+            .Parameters.AddWithValue("?hasta", hasta)
             .Connection = _Conexion
             Dim _Adaptador As New MySqlDataAdapter(_Comando)
             Dim _Tabla As New DataTable()
             _Adaptador.Fill(_Tabla)
+            If _Tabla.Rows(0)("km") IsNot DBNull.Value Then resultado = _Tabla.Rows(0)("km")
          End With
          Return resultado
       End Using

@@ -42,7 +42,10 @@ Public Class BaseDatos
         For Each p In O.GetType.GetProperties
             Dim t = p.PropertyType
             If p.CanWrite AndAlso p.GetIndexParameters.Length = 0 AndAlso (t.IsPrimitive OrElse t Is GetType(String) OrElse t Is GetType(Date) OrElse t Is GetType(Decimal)) Then
-                l.Add(p.Name & "=" & Convert.ToString(p.GetValue(O)))
+                Dim v = p.GetValue(O)
+                ' A DECIMAL column reads back with its own scale: 12.5 comes back as 12.50.
+                If TypeOf v Is Decimal Then v = CDec(v).ToString("0.##########")
+                l.Add(p.Name & "=" & Convert.ToString(v))
             End If
         Next
         Return String.Join("|", l)
