@@ -97,12 +97,9 @@ Public Class punto
     ''' <value>punto dentro del circulo</value>
     Public ReadOnly Property inCirculo(ByVal CentroCirculo As punto, ByVal Radio As Double) As Boolean
         Get
-            ' With no unit, none of the K, M or N branches match, so the distance comes back in
-            ' miles.
-            Dim unidadMedida As Char = Nothing
+            ' The distance in kilometres ("K"), compared with Radio, which is in metres, over 1000.
+            Dim unidadMedida As Char = "K"
             Dim distancia As Double = distance(CentroCirculo.latitud, CentroCirculo.longitud, Me.latitud, Me.longitud, unidadMedida)
-            ' Radio is divided by 1000 before being compared with that miles value, so a Radio of
-            ' 5000 means 5.
             If distancia <= Radio / 1000 Then
                 Return True
             Else

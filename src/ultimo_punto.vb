@@ -350,9 +350,8 @@ Public Class ultimo_punto
                 ' failure.
                 Throw New System.Exception(ex.Message)
             End Try
-            ' equipo_vehiculo_id is overwritten with whatever id the driver reports for this
-            ' insert.
-            Me.equipo_vehiculo_id = CInt(cmd.LastInsertedId)
+            ' The key is given by the caller, so only a positive LastInsertedId replaces it.
+            If cmd.LastInsertedId > 0 Then Me.equipo_vehiculo_id = CInt(cmd.LastInsertedId)
             Return CInt(cmd.LastInsertedId)
         End Using
     End Function

@@ -34,8 +34,8 @@ Public Class BaseDatos
     End Function
 
     ''' <summary>
-    ''' The plain values of an object (numbers, text, dates), one "name=value" a property, so that two
-    ''' rows compare in one Assert.Equal.
+    ''' The plain values of an object (numbers, text, dates, points), one "name=value" a property, so
+    ''' that two rows compare in one Assert.Equal.
     ''' </summary>
     Public Shared Function Campos(ByVal O As Object) As String
         Dim l As New List(Of String)
@@ -46,6 +46,9 @@ Public Class BaseDatos
                 ' A DECIMAL column reads back with its own scale: 12.5 comes back as 12.50.
                 If TypeOf v Is Decimal Then v = CDec(v).ToString("0.##########")
                 l.Add(p.Name & "=" & Convert.ToString(v))
+            ElseIf t Is GetType(punto) AndAlso p.GetValue(O) IsNot Nothing Then
+                Dim v As punto = p.GetValue(O)
+                l.Add(p.Name & "=" & v.lat2string & " " & v.lng2string)
             End If
         Next
         Return String.Join("|", l)
@@ -74,6 +77,25 @@ Public Class BaseDatos
         Assert.Equal(Campos(O), Campos(Leido(O, Llenar)))
         O.Delete(Conn)
         Assert.NotEqual(Campos(O), Campos(Leido(O, Llenar)))
+    End Sub
+
+    ''' <summary>
+    ''' A link row goes through Insert, Update after Cambiar(1), InsertUpdate after Cambiar(2) and
+    ''' Delete, read back each time from the list Listar gives (its key has two columns, so there is
+    ''' no FillBy to use), and is in FillList.
+    ''' </summary>
+    Public Sub Vinculo(ByVal O As Object, ByVal Listar As Func(Of IEnumerable(Of Object)), ByVal Cambiar As Action(Of Integer))
+        Dim Leer = Function() Campos(Listar().Single())
+        O.Insert(Conn)
+        Assert.Equal(Campos(O), Leer())
+        Dim todos As IEnumerable(Of Object) = O.GetType.GetMethod("FillList").Invoke(Nothing, {Conn})
+        Assert.Contains(Campos(O), todos.Select(Function(x) Campos(x)))
+        Cambiar(1) : O.Update(Conn)
+        Assert.Equal(Campos(O), Leer())
+        Cambiar(2) : O.InsertUpdate(Conn)
+        Assert.Equal(Campos(O), Leer())
+        O.Delete(Conn)
+        Assert.Empty(Listar())
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

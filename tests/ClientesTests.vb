@@ -164,24 +164,6 @@ Public Class ClientesTests
         Db.Escrituras(p, "FillBysf_guard_permission", Sub(n) p.description = "ver mapas " & n)
     End Sub
 
-    ''' <summary>
-    ''' A link row goes through Insert, Update, InsertUpdate and Delete, read back each time from
-    ''' the list Listar gives (the key has two columns, so there is no FillBy to use), and is in
-    ''' FillList.
-    ''' </summary>
-    Private Sub Vinculo(ByVal O As Object, ByVal Listar As Func(Of IEnumerable(Of Object)))
-        Dim Leer = Function() BaseDatos.Campos(Listar().Single())
-        O.Insert(Db.Conn)
-        Assert.Equal(BaseDatos.Campos(O), Leer())
-        Dim todos As IEnumerable(Of Object) = O.GetType.GetMethod("FillList").Invoke(Nothing, {Db.Conn})
-        Assert.Contains(BaseDatos.Campos(O), todos.Select(Function(x) BaseDatos.Campos(x)))
-        O.updated_at = #2/2/2025 9:00:00 AM# : O.Update(Db.Conn)
-        Assert.Equal(BaseDatos.Campos(O), Leer())
-        O.updated_at = #3/3/2025 9:00:00 AM# : O.InsertUpdate(Db.Conn)
-        Assert.Equal(BaseDatos.Campos(O), Leer())
-        O.Delete(Db.Conn)
-        Assert.Empty(Listar())
-    End Sub
 
     <Fact>
     Public Sub VinculosDeGruposYPermisos()
@@ -193,15 +175,15 @@ Public Class ClientesTests
 
         Dim gp As New sf_guard_group_permission With {.group_id = g.id, .permission_id = p.id, .created_at = #1/1/2025 8:00:00 AM#, .updated_at = #1/1/2025 8:00:00 AM#}
         Assert.Equal("operadores", gp.Sf_guard_group.name)
-        Vinculo(gp, Function() sf_guard_group_permission.FillListBySf_guard_group(CInt(g.id), Db.Conn))
+        Db.Vinculo(gp, Function() sf_guard_group_permission.FillListBySf_guard_group(CInt(g.id), Db.Conn), Sub(n) gp.updated_at = gp.updated_at.AddDays(n))
 
         Dim ug As New sf_guard_user_group With {.user_id = u.id, .group_id = g.id, .created_at = #1/1/2025 8:00:00 AM#, .updated_at = #1/1/2025 8:00:00 AM#}
         Assert.Equal("operadores", ug.Sf_guard_group.name)
-        Vinculo(ug, Function() sf_guard_user_group.FillListBySf_guard_group(CInt(g.id), Db.Conn))
+        Db.Vinculo(ug, Function() sf_guard_user_group.FillListBySf_guard_group(CInt(g.id), Db.Conn), Sub(n) ug.updated_at = ug.updated_at.AddDays(n))
 
         Dim up As New sf_guard_user_permission With {.user_id = u.id, .permission_id = p.id, .created_at = #1/1/2025 8:00:00 AM#, .updated_at = #1/1/2025 8:00:00 AM#}
         Assert.Equal("editar", up.Sf_guard_permission.name)
-        Vinculo(up, Function() sf_guard_user_permission.FillListBySf_guard_permission(CInt(p.id), Db.Conn))
+        Db.Vinculo(up, Function() sf_guard_user_permission.FillListBySf_guard_permission(CInt(p.id), Db.Conn), Sub(n) up.updated_at = up.updated_at.AddDays(n))
     End Sub
 
     <Fact>
