@@ -222,11 +222,11 @@ Public Class alarma_detenido_horario
                     Try
                         .CommandText = "INSERT INTO alarma_detenido_horario (hora_desde,hora_hasta,alarma_detenido_id) VALUES (?hora_desde,?hora_hasta,?alarma_detenido_id)"
                         param = .Parameters.Add("?hora_desde", MySqlDbType.Time, 0)
-                        param.Value = Me.hora_desde
+                        param.Value = Me.hora_desde.TimeOfDay
 
 
                         param = .Parameters.Add("?hora_hasta", MySqlDbType.Time, 0)
-                        param.Value = Me.hora_hasta
+                        param.Value = Me.hora_hasta.TimeOfDay
 
 
                         param = .Parameters.Add("?alarma_detenido_id", MySqlDbType.UInt32, 10)
@@ -274,11 +274,11 @@ Public Class alarma_detenido_horario
                         param.Value = Me.id
 
                         param = .Parameters.Add("?hora_desde", MySqlDbType.Time, 0)
-                        param.Value = Me.hora_desde
+                        param.Value = Me.hora_desde.TimeOfDay
 
 
                         param = .Parameters.Add("?hora_hasta", MySqlDbType.Time, 0)
-                        param.Value = Me.hora_hasta
+                        param.Value = Me.hora_hasta.TimeOfDay
 
 
                         param = .Parameters.Add("?alarma_detenido_id", MySqlDbType.UInt32, 10)
@@ -333,11 +333,11 @@ Public Class alarma_detenido_horario
                         End If
 
                         param = .Parameters.Add("?hora_desde", MySqlDbType.String, 0)
-                        param.Value = Me.hora_desde
+                        param.Value = Me.hora_desde.TimeOfDay
 
 
                         param = .Parameters.Add("?hora_hasta", MySqlDbType.String, 0)
-                        param.Value = Me.hora_hasta
+                        param.Value = Me.hora_hasta.TimeOfDay
 
 
                         param = .Parameters.Add("?alarma_detenido_id", MySqlDbType.UInt32, 10)

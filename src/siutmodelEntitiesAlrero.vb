@@ -210,8 +210,8 @@ Public Class alarma_zona_punto
                 .Connection = _Conexion
                 Try
                     .CommandText = "INSERT INTO alarma_zona_punto (punto,alarma_zona_id) VALUES (?punto,?alarma_zona_id)"
-                    Par = .Parameters.Add("?punto", MySql.Data.MySqlClient.MySqlDbType.String, 0)
-                    Par.Value = Me.punto
+                    Par = .Parameters.Add("?punto", MySql.Data.MySqlClient.MySqlDbType.Geometry)
+                    Par.Value = New MySql.Data.Types.MySqlGeometry(Me.punto.latitud, Me.punto.longitud)
                     Par = .Parameters.Add("?alarma_zona_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
                     Par.Value = Me.alarma_zona_id
                     .ExecuteNonQuery()
@@ -249,8 +249,8 @@ Public Class alarma_zona_punto
                     .CommandText = "UPDATE alarma_zona_punto SET punto=?punto,alarma_zona_id=?alarma_zona_id WHERE id=?id"
                     Par = .Parameters.Add("?id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
                     Par.Value = Me.id
-                    Par = .Parameters.Add("?punto", MySql.Data.MySqlClient.MySqlDbType.String, 0)
-                    Par.Value = Me.punto
+                    Par = .Parameters.Add("?punto", MySql.Data.MySqlClient.MySqlDbType.Geometry)
+                    Par.Value = New MySql.Data.Types.MySqlGeometry(Me.punto.latitud, Me.punto.longitud)
                     Par = .Parameters.Add("?alarma_zona_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
                     Par.Value = Me.alarma_zona_id
                     .ExecuteNonQuery()
@@ -290,8 +290,8 @@ Public Class alarma_zona_punto
                     Else
                         Par.Value = Me.id
                     End If
-                    Par = .Parameters.Add("?punto", MySql.Data.MySqlClient.MySqlDbType.String, 0)
-                    Par.Value = Me.punto
+                    Par = .Parameters.Add("?punto", MySql.Data.MySqlClient.MySqlDbType.Geometry)
+                    Par.Value = New MySql.Data.Types.MySqlGeometry(Me.punto.latitud, Me.punto.longitud)
                     Par = .Parameters.Add("?alarma_zona_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
                     Par.Value = Me.alarma_zona_id
                     .ExecuteNonQuery()

@@ -98,7 +98,52 @@ Public Class BaseDatos
         Assert.Empty(Listar())
     End Sub
 
+    Private _Smtp As stubs.ServidorSmtp
+    ''' <summary>
+    ''' The SMTP stand-in on 127.0.0.1:587, started on first use; the tests, as the calling program,
+    ''' accept its self-signed certificate.
+    ''' </summary>
+    Public ReadOnly Property Smtp As stubs.ServidorSmtp
+        Get
+            If _Smtp Is Nothing Then
+                Net.ServicePointManager.ServerCertificateValidationCallback = Function(a, b, c, d) True
+                _Smtp = New stubs.ServidorSmtp()
+            End If
+            Return _Smtp
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The subject of a message that the SMTP stand-in took, with its encoded words (RFC 2047,
+    ''' "Q" encoding, as Mono's SmtpClient writes them) decoded.
+    ''' </summary>
+    Public Shared Function Asunto(ByVal M As stubs.MensajeSmtp) As String
+        Dim cabecera = Text.RegularExpressions.Regex.Match(M.Datos, "^Subject: (.*(\r\n[ \t].*)*)", Text.RegularExpressions.RegexOptions.Multiline).Groups(1).Value.TrimEnd
+        Dim bytes As New List(Of Byte)
+        For Each palabra As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(cabecera, "=\?utf-8\?Q\?(.*?)\?=", Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim t = palabra.Groups(1).Value
+            Dim i = 0
+            While i < t.Length
+                If t(i) = "="c Then
+                    bytes.Add(Convert.ToByte(t.Substring(i + 1, 2), 16)) : i += 3
+                Else
+                    bytes.Add(AscW(If(t(i) = "_"c, " "c, t(i)))) : i += 1
+                End If
+            End While
+        Next
+        Return If(bytes.Count > 0, Text.Encoding.UTF8.GetString(bytes.ToArray), cabecera)
+    End Function
+
+    ''' <summary>
+    ''' The body of a message that the SMTP stand-in took, decoded from base64.
+    ''' </summary>
+    Public Shared Function Cuerpo(ByVal M As stubs.MensajeSmtp) As String
+        Dim partes = M.Datos.Split({vbCrLf & vbCrLf}, 2, StringSplitOptions.None)
+        Return Text.Encoding.UTF8.GetString(Convert.FromBase64String(partes(1).Replace(vbCrLf, "")))
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        If _Smtp IsNot Nothing Then _Smtp.Dispose()
         ClsVariablesSesion.Instancia.getConn.Close()
     End Sub
 End Class
