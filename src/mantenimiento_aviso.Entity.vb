@@ -72,8 +72,8 @@ Public Class mantenimiento_aviso
     End Sub
 
     ''' <summary>
-    ''' The Mantenimiento_servicio and Contacto objects are not copied, so the clone loads its own
-    ''' on first access.
+    ''' Copies every column and EstadoFila. The Mantenimiento_servicio and Contacto objects are not
+    ''' copied, so the clone loads its own on first access.
     ''' </summary>
     Public Function Clone() As mantenimiento_aviso
         Dim O As New mantenimiento_aviso
@@ -82,7 +82,7 @@ Public Class mantenimiento_aviso
             .id = id
             .contacto_id = contacto_id
             .mantenimiento_servicio_id = mantenimiento_servicio_id
-
+            .cantidad_avisos_hechos = cantidad_avisos_hechos
             .EstadoFila = EstadoFila
         End With
         Return O
