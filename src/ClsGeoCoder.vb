@@ -30,6 +30,8 @@ Public Class ClsGeoCoder
     ''' </summary>
     Public Function getUbicacion(ByVal Lat As Double, ByVal Lng As Double) As Boolean
         Try
+            ' Each lookup starts from a new geocoder, so a miss never finds an earlier address.
+            GeoCoder = New geocoder
             'intento buspcar de la base de datos
             GeoCoder.FillByLatLng(Lat, Lng, True, _Session.getConn)
             'si esta lo devuelvo
