@@ -7,9 +7,8 @@
 Imports Newtonsoft.Json
 
 Public Class ServidorGeocoding
-    Implements IDisposable
+    Inherits ServidorTcp
 
-    Private ReadOnly Escucha As TcpListener
     Private ReadOnly Lugares As New List(Of Tuple(Of Double, Double, String))
     Private _Peticiones As Integer
 
@@ -19,21 +18,12 @@ Public Class ServidorGeocoding
     Public Property Radio As Double = 1000
 
     Public Sub New(Optional ByVal Puerto As Integer = 0)
+        MyBase.New(Puerto)
         For Each linea In File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "lugares.txt"))
             Dim c = linea.Split(";"c)
             Lugares.Add(Tuple.Create(Double.Parse(c(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(c(1), Globalization.CultureInfo.InvariantCulture), c(2)))
         Next
-        Escucha = New TcpListener(IPAddress.Loopback, Puerto)
-        Escucha.Start()
-        Dim hilo As New Threading.Thread(AddressOf Aceptar) With {.IsBackground = True}
-        hilo.Start()
     End Sub
-
-    Public ReadOnly Property Puerto As Integer
-        Get
-            Return CType(Escucha.LocalEndpoint, IPEndPoint).Port
-        End Get
-    End Property
 
     ''' <summary>
     ''' How many geocoding requests it has answered.
@@ -44,41 +34,27 @@ Public Class ServidorGeocoding
         End Get
     End Property
 
-    Private Sub Aceptar()
-        Try
-            Do
-                Dim cliente = Escucha.AcceptTcpClient()
-                Dim hilo As New Threading.Thread(Sub() Atender(cliente)) With {.IsBackground = True}
-                hilo.Start()
-            Loop
-        Catch ex As Exception
-            ' The listener was stopped.
-        End Try
-    End Sub
-
-    Private Sub Atender(ByVal Cliente As TcpClient)
-        Using Cliente
-            Dim flujo = Cliente.GetStream()
-            Dim lector As New StreamReader(flujo)
-            ' A proxy gets the whole URL: GET http://maps.googleapis.com/maps/api/geocode/json?... HTTP/1.1
-            Dim pedido = lector.ReadLine()
-            Do While Not String.IsNullOrEmpty(lector.ReadLine())
-            Loop
-            Dim estado = "404 Not Found"
-            Dim cuerpo = ""
-            Dim url As Uri = Nothing
-            If pedido IsNot Nothing AndAlso Uri.TryCreate(pedido.Split(" "c)(1), UriKind.Absolute, url) AndAlso url.AbsolutePath = "/maps/api/geocode/json" Then
-                Dim latlng = Web.HttpUtility.ParseQueryString(url.Query)("latlng").Split(","c)
-                cuerpo = Responder(Double.Parse(latlng(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(latlng(1), Globalization.CultureInfo.InvariantCulture))
-                estado = "200 OK"
-                Threading.Interlocked.Increment(_Peticiones)
-            End If
-            Dim datos = Text.Encoding.UTF8.GetBytes(cuerpo)
-            Dim cabecera = Text.Encoding.ASCII.GetBytes("HTTP/1.1 " & estado & vbCrLf & "Content-Type: application/json; charset=UTF-8" & vbCrLf &
-                "Content-Length: " & datos.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
-            flujo.Write(cabecera, 0, cabecera.Length)
-            flujo.Write(datos, 0, datos.Length)
-        End Using
+    Protected Overrides Sub Atender(ByVal Cliente As TcpClient)
+        Dim flujo = Cliente.GetStream()
+        Dim lector As New StreamReader(flujo)
+        ' A proxy gets the whole URL: GET http://maps.googleapis.com/maps/api/geocode/json?... HTTP/1.1
+        Dim pedido = lector.ReadLine()
+        Do While Not String.IsNullOrEmpty(lector.ReadLine())
+        Loop
+        Dim estado = "404 Not Found"
+        Dim cuerpo = ""
+        Dim url As Uri = Nothing
+        If pedido IsNot Nothing AndAlso Uri.TryCreate(pedido.Split(" "c)(1), UriKind.Absolute, url) AndAlso url.AbsolutePath = "/maps/api/geocode/json" Then
+            Dim latlng = Web.HttpUtility.ParseQueryString(url.Query)("latlng").Split(","c)
+            cuerpo = Responder(Double.Parse(latlng(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(latlng(1), Globalization.CultureInfo.InvariantCulture))
+            estado = "200 OK"
+            Threading.Interlocked.Increment(_Peticiones)
+        End If
+        Dim datos = Text.Encoding.UTF8.GetBytes(cuerpo)
+        Dim cabecera = Text.Encoding.ASCII.GetBytes("HTTP/1.1 " & estado & vbCrLf & "Content-Type: application/json; charset=UTF-8" & vbCrLf &
+            "Content-Length: " & datos.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+        flujo.Write(cabecera, 0, cabecera.Length)
+        flujo.Write(datos, 0, datos.Length)
     End Sub
 
     ''' <summary>
@@ -98,8 +74,4 @@ Public Class ServidorGeocoding
         Dim c = Math.Sin(Lat1 * r) * Math.Sin(Lat2 * r) + Math.Cos(Lat1 * r) * Math.Cos(Lat2 * r) * Math.Cos((Lng1 - Lng2) * r)
         Return 6371000 * Math.Acos(Math.Max(-1, Math.Min(1, c)))
     End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Escucha.Stop()
-    End Sub
 End Class

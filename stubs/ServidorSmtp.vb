@@ -18,18 +18,14 @@ Public Class MensajeSmtp
 End Class
 
 Public Class ServidorSmtp
-    Implements IDisposable
+    Inherits ServidorTcp
 
-    Private ReadOnly Escucha As TcpListener
     Private ReadOnly Certificado As X509Certificate2
     Private ReadOnly _Mensajes As New List(Of MensajeSmtp)
 
     Public Sub New(Optional ByVal Puerto As Integer = 587)
+        MyBase.New(Puerto)
         Certificado = New X509Certificate2(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "smtp.pfx"), "")
-        Escucha = New TcpListener(IPAddress.Loopback, Puerto)
-        Escucha.Start()
-        Dim hilo As New Threading.Thread(AddressOf Aceptar) With {.IsBackground = True}
-        hilo.Start()
     End Sub
 
     ''' <summary>
@@ -49,81 +45,67 @@ Public Class ServidorSmtp
         End SyncLock
     End Sub
 
-    Private Sub Aceptar()
-        Try
-            Do
-                Dim cliente = Escucha.AcceptTcpClient()
-                Dim hilo As New Threading.Thread(Sub() Atender(cliente)) With {.IsBackground = True}
-                hilo.Start()
-            Loop
-        Catch ex As Exception
-            ' The listener was stopped.
-        End Try
-    End Sub
-
-    Private Sub Atender(ByVal Cliente As TcpClient)
-        Using Cliente
-            Dim flujo As Stream = Cliente.GetStream()
-            Dim lector As New StreamReader(flujo)
-            Dim escritor As New StreamWriter(flujo) With {.AutoFlush = True, .NewLine = vbCrLf}
-            Dim mensaje As MensajeSmtp = Nothing
-            escritor.WriteLine("220 localhost ESMTP")
-            Do
-                Dim linea = lector.ReadLine()
-                If linea Is Nothing Then Exit Do
-                Dim partes = linea.Split(" "c)
-                Select Case partes(0).ToUpperInvariant
-                    Case "EHLO", "HELO"
-                        escritor.WriteLine("250-localhost")
-                        If Not TypeOf flujo Is SslStream Then escritor.WriteLine("250-STARTTLS")
-                        escritor.WriteLine("250 AUTH LOGIN PLAIN")
-                    Case "STARTTLS"
-                        escritor.WriteLine("220 Ready to start TLS")
-                        Dim ssl As New SslStream(flujo)
-                        ssl.AuthenticateAsServer(Certificado, False, SslProtocols.Tls Or SslProtocols.Tls11 Or SslProtocols.Tls12, False)
-                        flujo = ssl
-                        lector = New StreamReader(flujo)
-                        escritor = New StreamWriter(flujo) With {.AutoFlush = True, .NewLine = vbCrLf}
-                    Case "AUTH"
-                        ' LOGIN asks for the user and the password; PLAIN may bring them on its line.
-                        If partes(1).ToUpperInvariant = "LOGIN" Then
-                            escritor.WriteLine("334 VXNlcm5hbWU6") : lector.ReadLine()
-                            escritor.WriteLine("334 UGFzc3dvcmQ6") : lector.ReadLine()
-                        ElseIf partes.Length < 3 Then
-                            escritor.WriteLine("334 ") : lector.ReadLine()
-                        End If
-                        escritor.WriteLine("235 Authentication successful")
-                    Case "MAIL"
-                        mensaje = New MensajeSmtp With {.De = Direccion(linea)}
-                        escritor.WriteLine("250 OK")
-                    Case "RCPT"
-                        mensaje.Para.Add(Direccion(linea))
-                        escritor.WriteLine("250 OK")
-                    Case "DATA"
-                        escritor.WriteLine("354 End data with <CR><LF>.<CR><LF>")
-                        Dim datos As New Text.StringBuilder
-                        Do
-                            linea = lector.ReadLine()
-                            If linea Is Nothing OrElse linea = "." Then Exit Do
-                            ' A leading dot was doubled by the sender.
-                            If linea.StartsWith(".") Then linea = linea.Substring(1)
-                            datos.Append(linea).Append(vbCrLf)
-                        Loop
-                        mensaje.Datos = datos.ToString
-                        SyncLock _Mensajes
-                            _Mensajes.Add(mensaje)
-                        End SyncLock
-                        escritor.WriteLine("250 OK")
-                    Case "QUIT"
-                        escritor.WriteLine("221 Bye")
-                        Exit Do
-                    Case "RSET", "NOOP"
-                        escritor.WriteLine("250 OK")
-                    Case Else
-                        escritor.WriteLine("502 Command not implemented")
-                End Select
-            Loop
-        End Using
+    Protected Overrides Sub Atender(ByVal Cliente As TcpClient)
+        Dim flujo As Stream = Cliente.GetStream()
+        Dim lector As New StreamReader(flujo)
+        Dim escritor As New StreamWriter(flujo) With {.AutoFlush = True, .NewLine = vbCrLf}
+        Dim mensaje As MensajeSmtp = Nothing
+        escritor.WriteLine("220 localhost ESMTP")
+        Do
+            Dim linea = lector.ReadLine()
+            If linea Is Nothing Then Exit Do
+            Dim partes = linea.Split(" "c)
+            Select Case partes(0).ToUpperInvariant
+                Case "EHLO", "HELO"
+                    escritor.WriteLine("250-localhost")
+                    If Not TypeOf flujo Is SslStream Then escritor.WriteLine("250-STARTTLS")
+                    escritor.WriteLine("250 AUTH LOGIN PLAIN")
+                Case "STARTTLS"
+                    escritor.WriteLine("220 Ready to start TLS")
+                    Dim ssl As New SslStream(flujo)
+                    ssl.AuthenticateAsServer(Certificado, False, SslProtocols.Tls Or SslProtocols.Tls11 Or SslProtocols.Tls12, False)
+                    flujo = ssl
+                    lector = New StreamReader(flujo)
+                    escritor = New StreamWriter(flujo) With {.AutoFlush = True, .NewLine = vbCrLf}
+                Case "AUTH"
+                    ' LOGIN asks for the user and the password; PLAIN may bring them on its line.
+                    If partes(1).ToUpperInvariant = "LOGIN" Then
+                        escritor.WriteLine("334 VXNlcm5hbWU6") : lector.ReadLine()
+                        escritor.WriteLine("334 UGFzc3dvcmQ6") : lector.ReadLine()
+                    ElseIf partes.Length < 3 Then
+                        escritor.WriteLine("334 ") : lector.ReadLine()
+                    End If
+                    escritor.WriteLine("235 Authentication successful")
+                Case "MAIL"
+                    mensaje = New MensajeSmtp With {.De = Direccion(linea)}
+                    escritor.WriteLine("250 OK")
+                Case "RCPT"
+                    mensaje.Para.Add(Direccion(linea))
+                    escritor.WriteLine("250 OK")
+                Case "DATA"
+                    escritor.WriteLine("354 End data with <CR><LF>.<CR><LF>")
+                    Dim datos As New Text.StringBuilder
+                    Do
+                        linea = lector.ReadLine()
+                        If linea Is Nothing OrElse linea = "." Then Exit Do
+                        ' A leading dot was doubled by the sender.
+                        If linea.StartsWith(".") Then linea = linea.Substring(1)
+                        datos.Append(linea).Append(vbCrLf)
+                    Loop
+                    mensaje.Datos = datos.ToString
+                    SyncLock _Mensajes
+                        _Mensajes.Add(mensaje)
+                    End SyncLock
+                    escritor.WriteLine("250 OK")
+                Case "QUIT"
+                    escritor.WriteLine("221 Bye")
+                    Exit Do
+                Case "RSET", "NOOP"
+                    escritor.WriteLine("250 OK")
+                Case Else
+                    escritor.WriteLine("502 Command not implemented")
+            End Select
+        Loop
     End Sub
 
     ''' <summary>
@@ -133,8 +115,4 @@ Public Class ServidorSmtp
         Dim desde = Linea.IndexOf("<"c) + 1
         Return Linea.Substring(desde, Linea.IndexOf(">"c) - desde)
     End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Escucha.Stop()
-    End Sub
 End Class
