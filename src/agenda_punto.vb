@@ -139,13 +139,17 @@ Public Class agenda_punto
             O.orden = Nothing
         End If
     End Sub
-    Public Sub FillByagenda_punto(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+    ''' <summary>
+    ''' Loads the row of the pair agenda_ruta_id and punto_interes_id, the table's key.
+    ''' </summary>
+    Public Sub FillByagenda_punto(ByVal agenda_ruta_id As Integer, ByVal punto_interes_id As Integer, ByRef _Conexion As MySqlConnection)
 
         Using Cmd As New MySqlCommand
             With Cmd
                 .CommandText = "SELECT " & CAMPOS & " FROM agenda_punto a WHERE agenda_ruta_id=?agenda_ruta_id AND punto_interes_id=?punto_interes_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?agenda_ruta_id", agenda_ruta_id)
+                .Parameters.AddWithValue("?punto_interes_id", punto_interes_id)
                 Dim Da As New MySqlDataAdapter(Cmd)
                 Dim Dt As New DataTable
                 Da.Fill(Dt)

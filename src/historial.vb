@@ -46,8 +46,8 @@ Public Class historial
     End Property
     Public ReadOnly Property inZona(lstPunto As List(Of punto), _conn As MySqlConnection) As Boolean
         Get
-            ' One point, or none, cannot form a polygon, so the answer is False without querying.
-            If lstPunto.Count > 1 Then
+            ' Two points or fewer cannot form a polygon, so the answer is False without querying.
+            If lstPunto.Count > 2 Then
                 ' Vertices are written latitude first, then longitude, the same order Insert uses
                 ' to store the point and CAMPOS uses to read it back (X as latitud, Y as
                 ' longitud). Swapping one place without the others breaks the containment test.

@@ -249,15 +249,16 @@ Public Class hoja_ruta_punto_interes
 
   End Sub
   ''' <summary>
-  ''' Only fills this instance when a row comes back. If nothing matches, the fields keep their
-  ''' current values.
+  ''' Loads the row of the pair punto_interes_id and hoja_ruta_id, the table's key. Only fills
+  ''' this instance when a row comes back. If nothing matches, the fields keep their current values.
   ''' </summary>
-  Public Sub FillByhoja_ruta_punto_interes(Id As Integer, ByRef _Conexion As MySqlConnection)
+  Public Sub FillByhoja_ruta_punto_interes(punto_interes_id As Integer, hoja_ruta_id As Integer, ByRef _Conexion As MySqlConnection)
     Using cmd As New MySqlCommand()
       With cmd
         .CommandText = "SELECT " & CAMPOS & " FROM hoja_ruta_punto_interes h WHERE punto_interes_id=?punto_interes_id AND hoja_ruta_id=?hoja_ruta_id"
         .Connection = _Conexion
-        .Parameters.AddWithValue("id", Id)
+        .Parameters.AddWithValue("?punto_interes_id", punto_interes_id)
+        .Parameters.AddWithValue("?hoja_ruta_id", hoja_ruta_id)
         Dim da As MySqlDataAdapter = New MySqlDataAdapter(cmd)
         Dim Dt As New DataTable()
         da.Fill(Dt)

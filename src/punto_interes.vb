@@ -196,9 +196,8 @@ Public Class punto_interes
             If _punto_interes_categoria Is Nothing Then
                 _punto_interes_categoria = New punto_interes_categoria
                 If punto_interes_categoria_id > 0 Then
-                    ' First throws when no cached category has this id. Zona instead falls back to
-                    ' an empty object.
-                    _punto_interes_categoria = (From pic In ClsEnumerados.Instancia.lstPuntoInteresCat Where pic.id = punto_interes_categoria_id).First
+                    ' A category missing from the cached list leaves the empty object, as Zona does.
+                    _punto_interes_categoria = If((From pic In ClsEnumerados.Instancia.lstPuntoInteresCat Where pic.id = punto_interes_categoria_id).FirstOrDefault, _punto_interes_categoria)
                 End If
             End If
             Return _punto_interes_categoria

@@ -169,6 +169,7 @@ Public Class ultimo_punto
         With Clon
             .equipo_vehiculo_id = Me.equipo_vehiculo_id
             .fechahora = Me.fechahora
+            .fechahora_real = Me.fechahora_real
             .punto = Me.punto
             .velocidad = Me.velocidad
             .curso = Me.curso
@@ -179,6 +180,7 @@ Public Class ultimo_punto
             .ignicion = Me.ignicion
             .caracteristica_id = Me.caracteristica_id
             .EstadoFila = Me.EstadoFila
+            .nivel = Me.nivel
         End With
         Return Clon
 

@@ -65,36 +65,58 @@ Public Class BaseDatos
     End Function
 
     ''' <summary>
-    ''' Takes O, already inserted, through the other writes of its class: it reads back equal with
-    ''' Llenar, Update and then InsertUpdate after Cambiar(1) and Cambiar(2) read back changed, and
-    ''' after Delete Llenar finds nothing.
+    ''' A new object of O's class, filled by its method Llenar with the values of O's key columns
+    ''' Claves, in that order.
+    ''' </summary>
+    Public Function LeidoPorClave(ByVal O As Object, ByVal Llenar As String, ByVal ParamArray Claves() As String) As Object
+        Dim x = Activator.CreateInstance(O.GetType)
+        CallByName(x, Llenar, CallType.Method, Claves.Select(Function(c) CallByName(O, c, CallType.Get)).Concat({Conn}).ToArray)
+        Return x
+    End Function
+
+    Private _Cerrada As MySqlConnection
+    ''' <summary>
+    ''' A connection of its own to the test database, closed, as a caller hands in one that it has
+    ''' not opened: the write it goes to must open it.
+    ''' </summary>
+    Public Function Cerrada() As MySqlConnection
+        If _Cerrada Is Nothing Then _Cerrada = New ClsVariablesSesion().getConn
+        _Cerrada.Close()
+        Return _Cerrada
+    End Function
+
+    ''' <summary>
+    ''' Takes O, already inserted, through the other writes of its class, each on a closed
+    ''' connection: it reads back equal with Llenar, Update and then InsertUpdate after Cambiar(1)
+    ''' and Cambiar(2) read back changed, and after Delete Llenar finds nothing.
     ''' </summary>
     Public Sub Escrituras(ByVal O As Object, ByVal Llenar As String, ByVal Cambiar As Action(Of Integer))
         Assert.Equal(Campos(O), Campos(Leido(O, Llenar)))
-        Cambiar(1) : O.Update(Conn)
+        Cambiar(1) : O.Update(Cerrada)
         Assert.Equal(Campos(O), Campos(Leido(O, Llenar)))
-        Cambiar(2) : O.InsertUpdate(Conn)
+        Cambiar(2) : O.InsertUpdate(Cerrada)
         Assert.Equal(Campos(O), Campos(Leido(O, Llenar)))
-        O.Delete(Conn)
+        O.Delete(Cerrada)
         Assert.NotEqual(Campos(O), Campos(Leido(O, Llenar)))
     End Sub
 
     ''' <summary>
     ''' A link row goes through Insert, Update after Cambiar(1), InsertUpdate after Cambiar(2) and
-    ''' Delete, read back each time from the list Listar gives (its key has two columns, so there is
-    ''' no FillBy to use), and is in FillList.
+    ''' Delete, each on a closed connection, read back each time from the list Listar gives, is in
+    ''' FillList, and Llenar, its FillBy, finds it by its key columns Claves.
     ''' </summary>
-    Public Sub Vinculo(ByVal O As Object, ByVal Listar As Func(Of IEnumerable(Of Object)), ByVal Cambiar As Action(Of Integer))
+    Public Sub Vinculo(ByVal O As Object, ByVal Listar As Func(Of IEnumerable(Of Object)), ByVal Cambiar As Action(Of Integer), ByVal Llenar As String, ByVal ParamArray Claves() As String)
         Dim Leer = Function() Campos(Listar().Single())
-        O.Insert(Conn)
+        O.Insert(Cerrada)
         Assert.Equal(Campos(O), Leer())
+        Assert.Equal(Campos(O), Campos(LeidoPorClave(O, Llenar, Claves)))
         Dim todos As IEnumerable(Of Object) = O.GetType.GetMethod("FillList").Invoke(Nothing, {Conn})
         Assert.Contains(Campos(O), todos.Select(Function(x) Campos(x)))
-        Cambiar(1) : O.Update(Conn)
+        Cambiar(1) : O.Update(Cerrada)
         Assert.Equal(Campos(O), Leer())
-        Cambiar(2) : O.InsertUpdate(Conn)
+        Cambiar(2) : O.InsertUpdate(Cerrada)
         Assert.Equal(Campos(O), Leer())
-        O.Delete(Conn)
+        O.Delete(Cerrada)
         Assert.Empty(Listar())
     End Sub
 
@@ -144,6 +166,7 @@ Public Class BaseDatos
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If _Smtp IsNot Nothing Then _Smtp.Dispose()
+        If _Cerrada IsNot Nothing Then _Cerrada.Close()
         ClsVariablesSesion.Instancia.getConn.Close()
     End Sub
 End Class

@@ -175,15 +175,15 @@ Public Class ClientesTests
 
         Dim gp As New sf_guard_group_permission With {.group_id = g.id, .permission_id = p.id, .created_at = #1/1/2025 8:00:00 AM#, .updated_at = #1/1/2025 8:00:00 AM#}
         Assert.Equal("operadores", gp.Sf_guard_group.name)
-        Db.Vinculo(gp, Function() sf_guard_group_permission.FillListBySf_guard_group(CInt(g.id), Db.Conn), Sub(n) gp.updated_at = gp.updated_at.AddDays(n))
+        Db.Vinculo(gp, Function() sf_guard_group_permission.FillListBySf_guard_group(CInt(g.id), Db.Conn), Sub(n) gp.updated_at = gp.updated_at.AddDays(n), "FillBysf_guard_group_permission", "group_id", "permission_id")
 
         Dim ug As New sf_guard_user_group With {.user_id = u.id, .group_id = g.id, .created_at = #1/1/2025 8:00:00 AM#, .updated_at = #1/1/2025 8:00:00 AM#}
         Assert.Equal("operadores", ug.Sf_guard_group.name)
-        Db.Vinculo(ug, Function() sf_guard_user_group.FillListBySf_guard_group(CInt(g.id), Db.Conn), Sub(n) ug.updated_at = ug.updated_at.AddDays(n))
+        Db.Vinculo(ug, Function() sf_guard_user_group.FillListBySf_guard_group(CInt(g.id), Db.Conn), Sub(n) ug.updated_at = ug.updated_at.AddDays(n), "FillBysf_guard_user_group", "user_id", "group_id")
 
         Dim up As New sf_guard_user_permission With {.user_id = u.id, .permission_id = p.id, .created_at = #1/1/2025 8:00:00 AM#, .updated_at = #1/1/2025 8:00:00 AM#}
         Assert.Equal("editar", up.Sf_guard_permission.name)
-        Db.Vinculo(up, Function() sf_guard_user_permission.FillListBySf_guard_permission(CInt(p.id), Db.Conn), Sub(n) up.updated_at = up.updated_at.AddDays(n))
+        Db.Vinculo(up, Function() sf_guard_user_permission.FillListBySf_guard_permission(CInt(p.id), Db.Conn), Sub(n) up.updated_at = up.updated_at.AddDays(n), "FillBysf_guard_user_permission", "user_id", "permission_id")
     End Sub
 
     <Fact>

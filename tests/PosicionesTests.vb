@@ -193,6 +193,11 @@ Public Class PosicionesTests
         Dim l As punto_interes = Db.Leido(pi, "FillBypunto_interes")
         Assert.Equal("Centro", l.Zona.nombre)
         Assert.Equal("Clientes", l.PuntoInteresCategoria.nombre)
+        ' A category made after the list was cached: the point gets an empty one.
+        Dim nueva As New punto_interes_categoria With {.nombre = "Nueva"}
+        nueva.Insert(Db.Conn)
+        Dim conNueva As New punto_interes With {.punto_interes_categoria_id = nueva.id}
+        Assert.Equal(0, conNueva.PuntoInteresCategoria.id)
         Assert.Equal({pi.id}, punto_interes.FillListByZona(z.id, Db.Conn).Select(Function(x) x.id))
         Assert.Equal({pi.id}, punto_interes.FillListByEntidad(ev.Vehiculo.cliente_id, Db.Conn).Select(Function(x) x.id))
         Assert.Contains(punto_interes.FillList(Db.Conn), Function(x) x.id = pi.id)
@@ -243,7 +248,7 @@ Public Class PosicionesTests
         hr.Insert(Db.Conn)
         Dim hp As New hoja_ruta_punto_interes With {.punto_interes_id = pi.id, .hoja_ruta_id = hr.id, .visitado = #7/1/2025 9:30:00 AM#, .orden = 2,
             .tiempo_visita = 15, .hora = #7/1/2025 9:00:00 AM#}
-        Db.Vinculo(hp, Function() hoja_ruta_punto_interes.FillListByHoja_ruta(hr.id, Db.Conn), Sub(n) hp.orden = 2 + n)
+        Db.Vinculo(hp, Function() hoja_ruta_punto_interes.FillListByHoja_ruta(hr.id, Db.Conn), Sub(n) hp.orden = 2 + n, "FillByhoja_ruta_punto_interes", "punto_interes_id", "hoja_ruta_id")
         hp.Insert(Db.Conn)
         Assert.Equal({hr.id}, hoja_ruta_punto_interes.FillListByPunto_interes(pi.id, Db.Conn).Select(Function(x) x.hoja_ruta_id))
         Assert.Equal(#7/1/2025#, hp.Hoja_ruta.fecha)
@@ -272,7 +277,7 @@ Public Class PosicionesTests
 
         Dim ap As New agenda_punto With {.agenda_ruta_id = ar.id, .punto_interes_id = 9, .orden = 3}
         Assert.Equal("tarde", ap.Agenda_ruta.turno)
-        Db.Vinculo(ap, Function() agenda_punto.FillListByAgenda_ruta(ar.id, Db.Conn), Sub(n) ap.orden = 3 + n)
+        Db.Vinculo(ap, Function() agenda_punto.FillListByAgenda_ruta(ar.id, Db.Conn), Sub(n) ap.orden = 3 + n, "FillByagenda_punto", "agenda_ruta_id", "punto_interes_id")
         Db.Escrituras(ar, "FillByagenda_ruta", Sub(n) ar.turno = "noche" & n)
     End Sub
 End Class
