@@ -93,8 +93,8 @@ Public Class alarma_caracteristica
         End Using
     End Function
     ''' <summary>
-    ''' Only the first matching row is loaded into this object; any further rows for the same alarm
-    ''' are ignored.
+    ''' Only the first matching row is loaded into this object, which is returned; any further rows
+    ''' for the same alarm are ignored.
     ''' </summary>
     Public Function FillListByAlarma(ByVal alarma_id As Integer, ByRef _Conexion As MySqlConnection) As alarma_caracteristica
         Using comm As New MySqlCommand
@@ -112,6 +112,7 @@ Public Class alarma_caracteristica
                 End If
             End With
         End Using
+        Return Me
     End Function
     Public Shared Function FillListByCaracteristica(ByVal caracteristica_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of alarma_caracteristica)
         Using comm As New MySqlCommand

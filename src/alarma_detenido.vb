@@ -323,7 +323,7 @@ Public Class alarma_detenido
 
       Try
         '-----Insert en tblmaestra
-        cmd.CommandText = "INSERT INTO alarma_detenido (timer_encendido,timer_apagado,tiempo_encendido,tiempo_apagado,dias_laboral,alarma_id) VALUES (?timer_encendido,?timer_apagado,?tiempo_encendido,?tiempo_apagado,?dias_laboral,?alarma_id)"
+        cmd.CommandText = "INSERT INTO alarma_detenido (timer_encendido,timer_apagado,tiempo_encendido,tiempo_apagado,dias_laboral,alarma_id,tiempo_cliente_no_hoja_ruta,tiempo_cliente_si_hoja_ruta) VALUES (?timer_encendido,?timer_apagado,?tiempo_encendido,?tiempo_apagado,?dias_laboral,?alarma_id,?tiempo_cliente_no_hoja_ruta,?tiempo_cliente_si_hoja_ruta)"
         _Parametro = cmd.Parameters.Add("?timer_encendido", MySqlDbType.UInt16, 3)
         _Parametro.Value = timer_encendido
         _Parametro = cmd.Parameters.Add("?timer_apagado", MySqlDbType.UInt16, 3)
@@ -342,6 +342,10 @@ Public Class alarma_detenido
         End If
         _Parametro = cmd.Parameters.Add("?alarma_id", MySqlDbType.UInt32, 10)
         _Parametro.Value = alarma_id
+        _Parametro = cmd.Parameters.Add("?tiempo_cliente_no_hoja_ruta", MySqlDbType.UInt24, 5)
+        _Parametro.Value = tiempo_cliente_no_hoja_ruta
+        _Parametro = cmd.Parameters.Add("?tiempo_cliente_si_hoja_ruta", MySqlDbType.UInt24, 5)
+        _Parametro.Value = tiempo_cliente_si_hoja_ruta
         cmd.ExecuteNonQuery()
         If _tran Is Nothing Then
           Tran.Commit()
@@ -380,7 +384,7 @@ Public Class alarma_detenido
 
       Try
         '-----Update en tblmaestra
-        cmd.CommandText = "UPDATE alarma_detenido SET timer_encendido=?timer_encendido,timer_apagado=?timer_apagado,tiempo_encendido=?tiempo_encendido,tiempo_apagado=?tiempo_apagado,dias_laboral=?dias_laboral,alarma_id=?alarma_id WHERE id=?id"
+        cmd.CommandText = "UPDATE alarma_detenido SET timer_encendido=?timer_encendido,timer_apagado=?timer_apagado,tiempo_encendido=?tiempo_encendido,tiempo_apagado=?tiempo_apagado,dias_laboral=?dias_laboral,alarma_id=?alarma_id,tiempo_cliente_no_hoja_ruta=?tiempo_cliente_no_hoja_ruta,tiempo_cliente_si_hoja_ruta=?tiempo_cliente_si_hoja_ruta WHERE id=?id"
         _Parametro = cmd.Parameters.Add("?id", MySqlDbType.UInt32, 10)
         _Parametro.Value = id
         _Parametro = cmd.Parameters.Add("?timer_encendido", MySqlDbType.UInt16, 3)
@@ -399,6 +403,10 @@ Public Class alarma_detenido
         End If
         _Parametro = cmd.Parameters.Add("?alarma_id", MySqlDbType.UInt32, 10)
         _Parametro.Value = alarma_id
+        _Parametro = cmd.Parameters.Add("?tiempo_cliente_no_hoja_ruta", MySqlDbType.UInt24, 5)
+        _Parametro.Value = tiempo_cliente_no_hoja_ruta
+        _Parametro = cmd.Parameters.Add("?tiempo_cliente_si_hoja_ruta", MySqlDbType.UInt24, 5)
+        _Parametro.Value = tiempo_cliente_si_hoja_ruta
         cmd.ExecuteNonQuery()
         If _tran Is Nothing Then
           Tran.Commit()
@@ -433,7 +441,7 @@ Public Class alarma_detenido
       cmd.Connection = _Conexion
 
       Try
-        cmd.CommandText = "INSERT INTO alarma_detenido (id,timer_encendido,timer_apagado,tiempo_encendido,tiempo_apagado,dias_laboral,alarma_id) VALUES (?id,?timer_encendido,?timer_apagado,?tiempo_encendido,?tiempo_apagado,?dias_laboral,?alarma_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE timer_encendido=?timer_encendido,timer_apagado=?timer_apagado,tiempo_encendido=?tiempo_encendido,tiempo_apagado=?tiempo_apagado,dias_laboral=?dias_laboral,alarma_id=?alarma_id"
+        cmd.CommandText = "INSERT INTO alarma_detenido (id,timer_encendido,timer_apagado,tiempo_encendido,tiempo_apagado,dias_laboral,alarma_id,tiempo_cliente_no_hoja_ruta,tiempo_cliente_si_hoja_ruta) VALUES (?id,?timer_encendido,?timer_apagado,?tiempo_encendido,?tiempo_apagado,?dias_laboral,?alarma_id,?tiempo_cliente_no_hoja_ruta,?tiempo_cliente_si_hoja_ruta)" & vbCrLf & " ON DUPLICATE KEY UPDATE timer_encendido=?timer_encendido,timer_apagado=?timer_apagado,tiempo_encendido=?tiempo_encendido,tiempo_apagado=?tiempo_apagado,dias_laboral=?dias_laboral,alarma_id=?alarma_id,tiempo_cliente_no_hoja_ruta=?tiempo_cliente_no_hoja_ruta,tiempo_cliente_si_hoja_ruta=?tiempo_cliente_si_hoja_ruta"
         _Parametro = cmd.Parameters.Add("?id", MySqlDbType.UInt32, 10)
         ' An id of 0 is sent as NULL so the database assigns a new id; a nonzero id that already
         ' exists takes the ON DUPLICATE KEY UPDATE branch and keeps its key.
@@ -458,6 +466,10 @@ Public Class alarma_detenido
         End If
         _Parametro = cmd.Parameters.Add("?alarma_id", MySqlDbType.UInt32, 10)
         _Parametro.Value = alarma_id
+        _Parametro = cmd.Parameters.Add("?tiempo_cliente_no_hoja_ruta", MySqlDbType.UInt24, 5)
+        _Parametro.Value = tiempo_cliente_no_hoja_ruta
+        _Parametro = cmd.Parameters.Add("?tiempo_cliente_si_hoja_ruta", MySqlDbType.UInt24, 5)
+        _Parametro.Value = tiempo_cliente_si_hoja_ruta
         cmd.ExecuteNonQuery()
         If _tran Is Nothing Then
           Tran.Commit()

@@ -168,17 +168,16 @@ Public Class enviarEmails
             Me.lst_Para.Add(a.Contacto.mail)
         Next
 
-        ' Only exceptions raised before the send reach this Catch, such as a malformed address in
-        ' To.Add; a failed send is caught inside EnviarMail.
+        ' A failed send, which EnviarMail reports as False, gives False; so does an exception raised
+        ' before the send, such as a malformed address in To.Add.
         Try
-            Me.EnviarMail()
+            If Not Me.EnviarMail() Then Return False
         Catch ex As Exception
             Return False
         End Try
 
         ' The CC list goes out as a separate mail with the recipients replaced. This runs only
-        ' after the first send returned without an exception. The CC send's result does not change
-        ' the True returned.
+        ' after the first send went out. The CC send's result does not change the True returned.
         If _session.isccalertas AndAlso _session.ccalertas IsNot Nothing Then
             lst_Para.Clear()
             For Each cc As String In _session.ccalertas

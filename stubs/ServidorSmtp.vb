@@ -2,8 +2,8 @@
 ' which can't be had here. test.sh maps smtp.gmail.com to 127.0.0.1 in /etc/hosts and makes the
 ' self-signed certificate smtp.pfx with openssl. The server listens on 127.0.0.1, answers EHLO with
 ' STARTTLS and AUTH, switches to TLS on STARTTLS (TLS 1.0 allowed, all that Mono's SmtpClient
-' offers), accepts any AUTH, takes MAIL FROM, RCPT TO, DATA up to the lone "." and QUIT, and keeps
-' each message in Mensajes for the tests to read.
+' offers), accepts any AUTH (or, with RechazarLogin set, refuses it with 535), takes MAIL FROM,
+' RCPT TO, DATA up to the lone "." and QUIT, and keeps each message in Mensajes for the tests to read.
 Imports System.Net.Security
 Imports System.Security.Authentication
 Imports System.Security.Cryptography.X509Certificates
@@ -38,6 +38,11 @@ Public Class ServidorSmtp
             End SyncLock
         End Get
     End Property
+
+    ''' <summary>
+    ''' When set, every AUTH is refused, as a server does with wrong credentials.
+    ''' </summary>
+    Public Property RechazarLogin As Boolean
 
     Public Sub Vaciar()
         SyncLock _Mensajes
@@ -75,7 +80,7 @@ Public Class ServidorSmtp
                     ElseIf partes.Length < 3 Then
                         escritor.WriteLine("334 ") : lector.ReadLine()
                     End If
-                    escritor.WriteLine("235 Authentication successful")
+                    escritor.WriteLine(If(RechazarLogin, "535 Authentication credentials invalid", "235 Authentication successful"))
                 Case "MAIL"
                     mensaje = New MensajeSmtp With {.De = Direccion(linea)}
                     escritor.WriteLine("250 OK")

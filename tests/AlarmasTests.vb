@@ -71,6 +71,19 @@ Public Class AlarmasTests
     End Sub
 
     <Fact>
+    Public Sub EnviarAlarmaConElLoginRechazadoDaFalse()
+        Dim ah = AlarmaDisparada("nueve@correo.example")
+        Db.Smtp.Vaciar()
+        Db.Smtp.RechazarLogin = True
+        Try
+            Assert.False(New enviarEmails(ClsVariablesSesion.Instancia).EnviarAlarma(ah))
+        Finally
+            Db.Smtp.RechazarLogin = False
+        End Try
+        Assert.Empty(Db.Smtp.Mensajes)
+    End Sub
+
+    <Fact>
     Public Sub AlarmaEscrituras()
         Dim ah = AlarmaDisparada("cinco@correo.example")
         Dim a As alarma = ah.Alarma
@@ -116,7 +129,7 @@ Public Class AlarmasTests
         Dim a As New alarma With {.descripcion = "parada", .activo = 1}
         a.Insert(Db.Conn)
         Dim ac As New alarma_caracteristica With {.alarma_id = a.id, .caracteristica_id = c.id, .valor = 15.25D, .opcion = "minutos"}
-        ac.Insert(Db.Conn)
+        ac.Insert(Db.Cerrada)
         Dim primera As New alarma_caracteristica
         primera.FillListByAlarma(a.id, Db.Conn)
         Assert.Equal(BaseDatos.Campos(ac), BaseDatos.Campos(primera))
@@ -132,7 +145,8 @@ Public Class AlarmasTests
     Public Sub AlarmaDetenidoYHorario()
         Dim a As New alarma With {.descripcion = "detenida", .activo = 1}
         a.Insert(Db.Conn)
-        Dim ad As New alarma_detenido With {.timer_encendido = 10, .timer_apagado = 20, .tiempo_encendido = 300, .tiempo_apagado = 600, .dias_laboral = "lunes,martes", .alarma_id = a.id}
+        Dim ad As New alarma_detenido With {.timer_encendido = 10, .timer_apagado = 20, .tiempo_encendido = 300, .tiempo_apagado = 600, .dias_laboral = "lunes,martes", .alarma_id = a.id,
+            .tiempo_cliente_no_hoja_ruta = 30, .tiempo_cliente_si_hoja_ruta = 45}
         ad.Insert(Db.Conn)
         Dim h As New alarma_detenido_horario With {.hora_desde = Today.AddHours(8.5), .hora_hasta = Today.AddHours(18), .alarma_detenido_id = ad.id}
         h.Insert(Db.Conn)
@@ -146,7 +160,11 @@ Public Class AlarmasTests
         Assert.Equal({h.id}, alarma_detenido_horario.FillListByAlarma_detenido(ad.id, Db.Conn).Select(Function(x) x.id))
         Assert.Contains(alarma_detenido_horario.FillList(Db.Conn), Function(x) x.id = h.id)
         Db.Escrituras(h, "FillByalarma_detenido_horario", Sub(n) h.hora_hasta = Today.AddHours(18 + n))
-        Db.Escrituras(ad, "FillByalarma_detenido", Sub(n) ad.timer_apagado = 20 + n)
+        Db.Escrituras(ad, "FillByalarma_detenido", Sub(n)
+                                                       ad.timer_apagado = 20 + n
+                                                       ad.tiempo_cliente_no_hoja_ruta = 30 + n
+                                                       ad.tiempo_cliente_si_hoja_ruta = 45 + n
+                                                   End Sub)
     End Sub
 
     <Fact>
@@ -154,7 +172,7 @@ Public Class AlarmasTests
         Dim a As New alarma With {.descripcion = "zona", .activo = 1}
         a.Insert(Db.Conn)
         Dim az As New alarma_zona With {.numero = 3, .nombre = "Puerto", .dias_laboral = "sabado", .alarma_id = a.id}
-        az.Insert(Db.Conn)
+        az.Insert(Db.Cerrada)
         Dim p As New alarma_zona_punto With {.punto = New punto(-34.61, -58.37), .alarma_zona_id = az.id}
         p.Insert(Db.Conn)
         Dim porAlarma As New alarma_zona
