@@ -168,15 +168,17 @@ Public Class vehiculo_icono
         
     End Sub
     ''' <summary>
-    ''' When no row matches, the fields keep their previous values.
+    ''' Loads the row of the pair icono_id and vehiculo_id, the table's key. When no row matches,
+    ''' the fields keep their previous values.
     ''' </summary>
-    Public Sub FillByvehiculo_icono(Id As Integer, ByRef _Conexion As MySqlConnection)
+    Public Sub FillByvehiculo_icono(icono_id As Integer, vehiculo_id As Integer, ByRef _Conexion As MySqlConnection)
         Using _cmd As New MySqlCommand()
             With _cmd
                 .CommandText = "SELECT " & CAMPOS & " FROM vehiculo_icono v WHERE icono_id=?icono_id AND vehiculo_id=?vehiculo_id"
                 .Connection = _Conexion
                 
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?icono_id", icono_id)
+                .Parameters.AddWithValue("?vehiculo_id", vehiculo_id)
                 Dim _da As New MySqlDataAdapter(_cmd)
                 Dim Dt As New DataTable
                 _da.Fill(Dt)
@@ -236,7 +238,7 @@ Public Class vehiculo_icono
       _cmd.Transaction = tran
       _cmd.Connection = _Conexion
       Try
-          _cmd.CommandText = "UPDATE vehiculo_icono SET WHERE icono_id=?icono_id AND vehiculo_id=?vehiculo_id"
+          _cmd.CommandText = "UPDATE vehiculo_icono SET icono_id=?icono_id,vehiculo_id=?vehiculo_id WHERE icono_id=?icono_id AND vehiculo_id=?vehiculo_id"
           _param = _cmd.Parameters.Add("?icono_id", MySqlDbType.UInt24, 5)
           _param.Value = icono_id
           _param = _cmd.Parameters.Add("?vehiculo_id", MySqlDbType.Int32, 11)
@@ -264,7 +266,7 @@ Public Class vehiculo_icono
       _cmd.Connection = _Conexion
       Try
             _cmd.CommandText = "INSERT INTO vehiculo_icono (icono_id,vehiculo_id) VALUES (?icono_id,?vehiculo_id)" & vbCrLf
- _cmd.CommandText += " ON DUPLICATE KEY UPDATE"
+ _cmd.CommandText += " ON DUPLICATE KEY UPDATE icono_id=?icono_id,vehiculo_id=?vehiculo_id"
             _param = _cmd.Parameters.Add("?icono_id", MySqlDbType.UInt24, 5)
             _param.Value = icono_id
             _param = _cmd.Parameters.Add("?vehiculo_id", MySqlDbType.Int32, 11)

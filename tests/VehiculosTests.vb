@@ -108,7 +108,7 @@ Public Class VehiculosTests
     <Fact>
     Public Sub VehiculoTipoEIcono()
         Dim t As New vehiculo_tipo With {.nombre = "Utilitario", .imagen = "util.png"}
-        t.Insert(Db.Conn)
+        t.Insert(Db.Cerrada)
         Assert.Contains(vehiculo_tipo.FillList(Db.Conn), Function(x) x.id = t.id)
         Db.Escrituras(t, "FillByvehiculo_tipo", Sub(n) t.imagen = "util" & n & ".png")
         Dim i As New icono With {.nombre = "flecha", .grados = 90, .tamano = "32x32"}
@@ -129,14 +129,18 @@ Public Class VehiculosTests
         Assert.Equal(i.id, l.icono_id)
         Assert.Equal(v.chapa, l.Vehiculo.chapa)
         Assert.Contains(vehiculo_icono.FillList(Db.Conn), Function(x) x.vehiculo_id = v.id)
-        vi.Delete(Db.Conn)
+        ' Both columns are the key, so Update and InsertUpdate leave the row as it is.
+        Assert.True(vi.Update(Db.Cerrada))
+        vi.InsertUpdate(Db.Cerrada)
+        Assert.Equal(BaseDatos.Campos(vi), BaseDatos.Campos(Db.LeidoPorClave(vi, "FillByvehiculo_icono", "icono_id", "vehiculo_id")))
+        vi.Delete(Db.Cerrada)
         Assert.Empty(vehiculo_icono.FillListByVehiculo(v.id, Db.Conn))
     End Sub
 
     <Fact>
     Public Sub EquipoEscrituras()
         Dim e As New equipo With {.descripcion = "Tracker", .marca = "Generica", .modelo = "T2", .tipo = "gps"}
-        e.Insert(Db.Conn)
+        e.Insert(Db.Cerrada)
         Dim v = NuevoVehiculo()
         Dim ev = NuevoEquipoVehiculo(v, #1/1/2025#, equipo_id:=e.id)
         ClsEnumerados.Instancia.lstEquipoVehiculo = Nothing
