@@ -7,6 +7,8 @@ cd "$(dirname "$0")"
 bash db/setup.sh
 # The SMTP stand-in in stubs/ answers for smtp.gmail.com, with a self-signed certificate.
 grep -q ' smtp.gmail.com$' /etc/hosts || echo '127.0.0.1 smtp.gmail.com' >> /etc/hosts
+# Geocoding requests made without a proxy stay on this machine.
+grep -q ' maps.googleapis.com$' /etc/hosts || echo '127.0.0.1 maps.googleapis.com' >> /etc/hosts
 if [ ! -f stubs/smtp.pfx ]; then
   openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj /CN=smtp.gmail.com -keyout /tmp/alrero-smtp.key -out /tmp/alrero-smtp.crt 2>/dev/null
   openssl pkcs12 -export -in /tmp/alrero-smtp.crt -inkey /tmp/alrero-smtp.key -out stubs/smtp.pfx -passout pass: \

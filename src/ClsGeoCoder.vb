@@ -54,7 +54,7 @@ Public Class ClsGeoCoder
                     GeoCoder.googleresponse = JsonConvert.DeserializeObject(Of GoogleGeoCodeResponse)(google)
                     intentos -= 1
                     'si lo intento 5 veces y no lo logro 
-                    If intentos <= 0 Then Return False
+                    If intentos <= 0 AndAlso (google.Contains("ZERO_RESULTS") Or google.Length = 0) Then Return False
                 End While
 
                 If IsNumeric(Lat) And IsNumeric(Lng) Then
@@ -149,12 +149,12 @@ Public Class ClsGeoCoder
             ClsVariablesSesion.Instancia.Proxy = JsonConvert.DeserializeObject(Of List(Of proxy_ip))(reader.ReadToEnd())
             reader.Close()
         End If
-        ' A proxy is drawn from the list only when it holds more than one entry; otherwise an
-        ' empty proxy_ip is returned.
-        If ClsVariablesSesion.Instancia.Proxy.Count > 1 Then
+        ' A proxy is drawn from the list when it holds one entry or more; with none, Nothing is
+        ' returned and geturl makes the request without a proxy.
+        If ClsVariablesSesion.Instancia.Proxy.Count > 0 Then
             Dim index As Integer = Math.Ceiling(Rnd() * ClsVariablesSesion.Instancia.Proxy.Count - 1)
             Return ClsVariablesSesion.Instancia.Proxy(index)
         End If
-        Return New proxy_ip()
+        Return Nothing
     End Function
 End Class

@@ -203,12 +203,16 @@ Public Class geocoder
 		End If
 	End Sub
 
+	''' <summary>
+	''' The table has no id column: its key is the point, so the row read is the one at this
+	''' object's latitud and longitud, found as Update finds it; Id is not used.
+	''' </summary>
 	Public Sub FillBygeocoder( ByVal Id As  Integer ,ByRef _Conexion As MySqlConnection)
 		Using _Sql As New MySqlCommand
 			With _Sql
-				.CommandText = "SELECT " & geocoder.CAMPOS & " FROM geocoder.geocoder g WHERE punto=?punto"
+				.CommandText = "SELECT " & geocoder.CAMPOS & " FROM geocoder.geocoder g WHERE punto=GeomFromText(?punto)"
 				.Connection = _Conexion
-				.Parameters.AddWithValue("id",Id)
+				.Parameters.AddWithValue("?punto", "Point(" & latitud.ToString.Replace(",",".") & " " & longitud.ToString.Replace(",",".") & ")")
 				Dim _Da As New MySqlDataAdapter(_Sql)
 				Dim _Dt As New DataTable
 				_Da.Fill(_Dt)

@@ -24,7 +24,7 @@ Public Class GeocoderTests
 
     <Fact>
     Public Sub GetUbicacionPreguntaAGoogleYGuardaEnElCache()
-        ListaDeProxys(Google.Puerto, Google.Puerto)
+        ListaDeProxys(Google.Puerto)
         Dim g As New ClsGeoCoder(ClsVariablesSesion.Instancia)
         Assert.True(g.getUbicacion(-34.6035, -58.3815))
         Assert.Equal("Av. Corrientes 1000, C1043 CABA, Argentina", g.GeoCoder.ubicacion)
@@ -63,12 +63,10 @@ Public Class GeocoderTests
         Dim puertos = {CType(muerto1.LocalEndpoint, Net.IPEndPoint).Port, CType(muerto2.LocalEndpoint, Net.IPEndPoint).Port}
         muerto1.Stop() : muerto2.Stop()
         ListaDeProxys(puertos)
-        Dim antes = Lineas("GeoCoder")
+        ' Once both are gone the requests go without a proxy, to the service's host, which test.sh
+        ' maps to 127.0.0.1, where nothing answers.
         Assert.False(New ClsGeoCoder(ClsVariablesSesion.Instancia).getUbicacion(-38.0, -57.54))
-        Dim quedan = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of proxy_ip))(IO.File.ReadAllText(Proxys))
-        Assert.Equal(1, quedan.Count)
-        Assert.Contains(quedan.Single.Port, puertos)
-        Assert.True(Lineas("GeoCoder") > antes)
+        Assert.Empty(Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of proxy_ip))(IO.File.ReadAllText(Proxys)))
     End Sub
 
     <Fact>
@@ -90,6 +88,9 @@ Public Class GeocoderTests
             l.FillByLatLng(-34.60372, -58.38158, caja, Db.Conn)
             Assert.Equal(BaseDatos.Campos(g), BaseDatos.Campos(l))
         Next
+        Dim porPunto As New geocoder With {.latitud = g.latitud, .longitud = g.longitud}
+        porPunto.FillBygeocoder(0, Db.Conn)
+        Assert.Equal(BaseDatos.Campos(g), BaseDatos.Campos(porPunto))
         Dim lejos As New geocoder
         lejos.FillByLatLng(-34.6047, -58.3816, Db.Conn)
         Assert.Equal("", lejos.ubicacion)
