@@ -39,7 +39,7 @@ Public Class MantenimientosTests
         Dim s = NuevoServicio("Frenos")
         Dim ms As New mantenimiento_servicio With {.proximo_servicio_f = #8/1/2025#, .proximo_servicio_o = 30000, .aviso_fecha = #7/25/2025#, .aviso_odometro = 29000,
             .mantenimiento_vehiculo_id = m.id, .servicio_id = s.id, .observacion = "pastillas", .precio = 800.25D}
-        ms.Insert(Db.Conn)
+        ms.Insert(Db.Cerrada)
         Dim c As New contacto With {.nombre = "Taller", .mail = "taller@correo.example"}
         c.Insert(Db.Conn)
         Dim a As New mantenimiento_aviso With {.contacto_id = c.id, .mantenimiento_servicio_id = ms.id, .cantidad_avisos_hechos = 2}
