@@ -89,7 +89,7 @@ Public Class sf_guard_forgot_password
         Get
             If _Sf_guard_user Is Nothing Then
                 _Sf_guard_user = New sf_guard_user
-                If _user_id > 0 Then
+                If Val(_user_id) > 0 Then
                     _Sf_guard_user.FillBysf_guard_user(CInt(_user_id), ClsVariablesSesion.Instancia.getConn)
                 End If
             End If

@@ -21,7 +21,7 @@ Public Class sf_guard_group_permission
             ' greater than 0. The result is cached and not reloaded if group_id changes later.
             If Me._Sf_guard_group Is Nothing Then
                 Me._Sf_guard_group = New sf_guard_group
-                If Me.group_id > 0 Then Me._Sf_guard_group.FillBysf_guard_group(Me.group_id, ClsVariablesSesion.Instancia.getConn)
+                If Val(Me.group_id) > 0 Then Me._Sf_guard_group.FillBysf_guard_group(Me.group_id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return Me._Sf_guard_group
         End Get
@@ -118,15 +118,16 @@ Public Class sf_guard_group_permission
         If Fila.Item("updated_at") IsNot DBNull.Value Then O.updated_at = DateTime.Parse(Fila.Item("updated_at").ToString) Else O.updated_at = "1900-01-01 00:00:00"
     End Sub
     ''' <summary>
-    ''' Fills this instance from the first row returned. If none is returned, the fields keep their
-    ''' existing values.
+    ''' Fills this instance from the row of the pair group_id and permission_id, the table's key.
+    ''' If none is returned, the fields keep their existing values.
     ''' </summary>
-    Public Sub FillBysf_guard_group_permission(Id As Integer, ByRef _Conexion As MySqlConnection)
+    Public Sub FillBysf_guard_group_permission(group_id As Integer, permission_id As Integer, ByRef _Conexion As MySqlConnection)
         Using _Comando As New MySqlCommand
             With _Comando
                 .CommandText = "SELECT " & CAMPOS & " FROM sf_guard_group_permission s WHERE group_id=?group_id AND permission_id=?permission_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?group_id", group_id)
+                .Parameters.AddWithValue("?permission_id", permission_id)
                 Dim Da As New MySqlDataAdapter(_Comando)
                 Dim Dt As New DataTable
                 Da.Fill(Dt)

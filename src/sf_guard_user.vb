@@ -407,10 +407,10 @@ Public Class sf_guard_user
         End If
 
         If Not Fila("is_active") Is System.DBNull.Value Then
-            ' With no Else branch, a NULL is_active keeps whatever the object already held. That
-            ' is 0 for a fresh object from CargarLista, but the earlier value when
-            ' FillBysf_guard_user refills Me. CBool turns any nonzero value into 1.
+            ' CBool turns any nonzero value into 1; a NULL is_active reads as 0.
             O.is_active = CInt(IIf(CBool(Fila("is_active")), 1, 0))
+        Else
+            O.is_active = 0
         End If
 
         If Not Fila("is_super_admin") Is System.DBNull.Value Then
@@ -773,14 +773,7 @@ Public Class sf_guard_user
                 End If
 
                 Parametro = cmd.Parameters.Add("?is_active", MySqlDbType.Int16, 1)
-                ' Unlike Insert and Update, an is_active of 0 is sent here as NULL. CargarFila
-                ' skips a NULL is_active, so reading such a row back leaves the field at its
-                ' previous value rather than 0.
-                If is_active = 0 Then
-                    Parametro.Value = DBNull.Value
-                Else
-                    Parametro.Value = is_active
-                End If
+                Parametro.Value = is_active
 
                 Parametro = cmd.Parameters.Add("?is_super_admin", MySqlDbType.Int16, 1)
                 Parametro.Value = is_super_admin

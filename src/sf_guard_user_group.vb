@@ -27,7 +27,7 @@ Public Class sf_guard_user_group
         Get
             If _Sf_guard_group Is Nothing Then
                 _Sf_guard_group = New sf_guard_group
-                If _group_id > 0 Then _Sf_guard_group.FillBysf_guard_group(_group_id, ClsVariablesSesion.Instancia.getConn)
+                If Val(_group_id) > 0 Then _Sf_guard_group.FillBysf_guard_group(_group_id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Sf_guard_group
         End Get
@@ -135,12 +135,16 @@ Public Class sf_guard_user_group
             O.updated_at = "1900-01-01 00:00:00"
         End If
     End Sub
-    Public Sub FillBysf_guard_user_group(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+    ''' <summary>
+    ''' Loads the row of the pair user_id and group_id, the table's key.
+    ''' </summary>
+    Public Sub FillBysf_guard_user_group(ByVal user_id As Integer, ByVal group_id As Integer, ByRef _Conexion As MySqlConnection)
         Using Comm As New MySqlCommand
             With Comm
                 .CommandText = "SELECT " & CAMPOS & " FROM sf_guard_user_group s WHERE user_id=?user_id AND group_id=?group_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?user_id", user_id)
+                .Parameters.AddWithValue("?group_id", group_id)
                 Dim Da As New MySqlDataAdapter(Comm)
                 Dim Dt As New DataTable
                 Da.Fill(Dt)

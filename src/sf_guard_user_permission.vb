@@ -27,7 +27,7 @@ Public Class sf_guard_user_permission
         Get
             If _Sf_guard_permission Is Nothing Then
                 _Sf_guard_permission = New sf_guard_permission
-                If _permission_id > 0 Then _Sf_guard_permission.FillBysf_guard_permission(_permission_id, ClsVariablesSesion.Instancia.getConn)
+                If Val(_permission_id) > 0 Then _Sf_guard_permission.FillBysf_guard_permission(_permission_id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Sf_guard_permission
         End Get
@@ -135,12 +135,16 @@ Public Class sf_guard_user_permission
             O.updated_at = "1900-01-01 00:00:00"
         End If
     End Sub
-    Public Sub FillBysf_guard_user_permission(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+    ''' <summary>
+    ''' Loads the row of the pair user_id and permission_id, the table's key.
+    ''' </summary>
+    Public Sub FillBysf_guard_user_permission(ByVal user_id As Integer, ByVal permission_id As Integer, ByRef _Conexion As MySqlConnection)
         Using Comm As New MySqlCommand
             With Comm
                 .CommandText = "SELECT " & CAMPOS & " FROM sf_guard_user_permission s WHERE user_id=?user_id AND permission_id=?permission_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?user_id", user_id)
+                .Parameters.AddWithValue("?permission_id", permission_id)
                 Dim Da As New MySqlDataAdapter(Comm)
                 Dim Dt As New DataTable
                 Da.Fill(Dt)

@@ -141,6 +141,17 @@ Public Class ClientesTests
     End Sub
 
     <Fact>
+    Public Sub UnUsuarioInactivoGuardadoConInsertUpdateQuedaEnCero()
+        Dim u = NuevoUsuarioWeb("inactivo")
+        u.is_active = 0 : u.InsertUpdate(Db.Conn)
+        Using cmd As New MySqlCommand("SELECT is_active FROM sf_guard_user WHERE id=?id", Db.Conn)
+            cmd.Parameters.AddWithValue("?id", u.id)
+            Assert.Equal(0, CInt(cmd.ExecuteScalar))
+        End Using
+        u.Delete(Db.Conn)
+    End Sub
+
+    <Fact>
     Public Sub SfGuardUserPorNombre()
         Dim u = NuevoUsuarioWeb("porNombre")
         Dim l As New sf_guard_user
@@ -184,6 +195,16 @@ Public Class ClientesTests
         Dim up As New sf_guard_user_permission With {.user_id = u.id, .permission_id = p.id, .created_at = #1/1/2025 8:00:00 AM#, .updated_at = #1/1/2025 8:00:00 AM#}
         Assert.Equal("editar", up.Sf_guard_permission.name)
         Db.Vinculo(up, Function() sf_guard_user_permission.FillListBySf_guard_permission(CInt(p.id), Db.Conn), Sub(n) up.updated_at = up.updated_at.AddDays(n), "FillBysf_guard_user_permission", "user_id", "permission_id")
+    End Sub
+
+    <Fact>
+    Public Sub SinIdElUsuarioGrupoOPermisoEsUnObjetoVacio()
+        Dim Vacio = Function(o As Object) BaseDatos.Campos(o) = BaseDatos.Campos(Activator.CreateInstance(o.GetType))
+        Assert.True(Vacio(New sf_guard_group_permission().Sf_guard_group))
+        Assert.True(Vacio(New sf_guard_user_group().Sf_guard_group))
+        Assert.True(Vacio(New sf_guard_user_permission().Sf_guard_permission))
+        Assert.True(Vacio(New sf_guard_remember_key().Sf_guard_user))
+        Assert.True(Vacio(New sf_guard_forgot_password().Sf_guard_user))
     End Sub
 
     <Fact>
