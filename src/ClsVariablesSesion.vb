@@ -25,7 +25,7 @@ Public Class ClsVariablesSesion
             ' off, so each instance holds its own physical connection.
             _conn.ConnectionString = "server=" + ClsVariablesSesion._DbDomain + "; persist security info=False;database=" + _Db + ";logging=True;password=" + ClsVariablesSesion._DbPass + ";user id=" + ClsVariablesSesion._DbUser + ";connect timeout=150;default command timeout=160;Port=" + ClsVariablesSesion._Port + ";Pooling=false;Connection Lifetime=1; Max Pool Size=1;Allow User Variables=True;allow zero datetime=yes"
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -94,11 +94,11 @@ Public Class ClsVariablesSesion
 
     Public Sub IniciarTrn()
         Try
-            ' Needs an open connection. If starting a transaction fails, the current one is rolled
-            ' back and a new one is started.
+            ' Needs an open connection. If starting a transaction fails, the current one, if any, is
+            ' rolled back and a new one is started.
             _trn = getConn.BeginTransaction
         Catch ex As Exception
-            Me._trn.Rollback()
+            If Me._trn IsNot Nothing Then Me._trn.Rollback()
             Me._trn = getConn.BeginTransaction
         End Try
     End Sub
