@@ -161,7 +161,7 @@ Public Class agenda_punto
     End Sub
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim Cmd As New MySqlCommand
-        Dim Id As New MySqlParameter
+        Dim Parametro As New MySqlParameter
         Dim Tr As MySqlTransaction
         Try
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -180,12 +180,12 @@ Public Class agenda_punto
                     .CommandText = "INSERT INTO agenda_punto (agenda_ruta_id,punto_interes_id,orden) VALUES (?agenda_ruta_id,?punto_interes_id,?orden)"
                     ' Declared types: UInt24 for the route id and orden, UInt32 for the point
                     ' id. Values outside the unsigned range of these types do not fit them.
-                    Id = .Parameters.Add("?agenda_ruta_id", MySqlDbType.UInt24, 5)
-                    Id.Value = agenda_ruta_id
-                    Id = .Parameters.Add("?punto_interes_id", MySqlDbType.UInt32, 10)
-                    Id.Value = punto_interes_id
-                    Id = .Parameters.Add("?orden", MySqlDbType.UInt24, 5)
-                    Id.Value = orden
+                    Parametro = .Parameters.Add("?agenda_ruta_id", MySqlDbType.UInt24, 5)
+                    Parametro.Value = agenda_ruta_id
+                    Parametro = .Parameters.Add("?punto_interes_id", MySqlDbType.UInt32, 10)
+                    Parametro.Value = punto_interes_id
+                    Parametro = .Parameters.Add("?orden", MySqlDbType.UInt24, 5)
+                    Parametro.Value = orden
                     .ExecuteNonQuery()
                     If _tran Is Nothing Then
                         Tr.Commit()
@@ -211,7 +211,7 @@ Public Class agenda_punto
     ''' </summary>
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim Cmd As New MySqlCommand
-        Dim Id As New MySqlParameter
+        Dim Parametro As New MySqlParameter
         Dim Tr As MySqlTransaction
         Try
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -225,12 +225,12 @@ Public Class agenda_punto
             With Cmd
                 Try
                     .CommandText = "UPDATE agenda_punto SET orden=?orden WHERE agenda_ruta_id=?agenda_ruta_id AND punto_interes_id=?punto_interes_id"
-                    Id = .Parameters.Add("?agenda_ruta_id", MySqlDbType.UInt24, 5)
-                    Id.Value = agenda_ruta_id
-                    Id = .Parameters.Add("?punto_interes_id", MySqlDbType.UInt32, 10)
-                    Id.Value = punto_interes_id
-                    Id = .Parameters.Add("?orden", MySqlDbType.UInt24, 5)
-                    Id.Value = orden
+                    Parametro = .Parameters.Add("?agenda_ruta_id", MySqlDbType.UInt24, 5)
+                    Parametro.Value = agenda_ruta_id
+                    Parametro = .Parameters.Add("?punto_interes_id", MySqlDbType.UInt32, 10)
+                    Parametro.Value = punto_interes_id
+                    Parametro = .Parameters.Add("?orden", MySqlDbType.UInt24, 5)
+                    Parametro.Value = orden
                     .ExecuteNonQuery()
                     If _tran Is Nothing Then
                         Tr.Commit()
@@ -254,7 +254,7 @@ Public Class agenda_punto
     ''' </summary>
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim Cmd As New MySqlCommand
-        Dim Id As New MySqlParameter
+        Dim Parametro As New MySqlParameter
         Dim Tr As MySqlTransaction
         Try
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -268,12 +268,12 @@ Public Class agenda_punto
             With Cmd
                 Try
                     .CommandText = "INSERT INTO agenda_punto (agenda_ruta_id,punto_interes_id,orden) VALUES (?agenda_ruta_id,?punto_interes_id,?orden)" & vbCrLf & " ON DUPLICATE KEY UPDATE orden=?orden"
-                    Id = .Parameters.Add("?agenda_ruta_id", MySqlDbType.UInt24, 5)
-                    Id.Value = agenda_ruta_id
-                    id = .Parameters.Add("?punto_interes_id", MySqlDbType.UInt32, 10)
-                    Id.Value = punto_interes_id
-                    id = .Parameters.Add("?orden", MySqlDbType.UInt24, 5)
-                    Id.Value = orden
+                    Parametro = .Parameters.Add("?agenda_ruta_id", MySqlDbType.UInt24, 5)
+                    Parametro.Value = agenda_ruta_id
+                    Parametro = .Parameters.Add("?punto_interes_id", MySqlDbType.UInt32, 10)
+                    Parametro.Value = punto_interes_id
+                    Parametro = .Parameters.Add("?orden", MySqlDbType.UInt24, 5)
+                    Parametro.Value = orden
                     .ExecuteNonQuery()
                     If _tran Is Nothing Then
                         Tr.Commit()
@@ -300,7 +300,7 @@ Public Class agenda_punto
     ''' </summary>
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim Cmd As New MySqlCommand
-        Dim Id As New MySqlParameter
+        Dim Parametro As New MySqlParameter
         Dim Tr As MySqlTransaction
         Try
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -314,10 +314,10 @@ Public Class agenda_punto
             With Cmd
                 Try
                     .CommandText = "DELETE FROM agenda_punto WHERE agenda_ruta_id=?agenda_ruta_id AND punto_interes_id=?punto_interes_id"
-                    Id = .Parameters.Add("?agenda_ruta_id", MySqlDbType.UInt24, 5)
-                    Id.Value = agenda_ruta_id
-                    Id = .Parameters.Add("?punto_interes_id", MySqlDbType.UInt32, 10)
-                    Id.Value = punto_interes_id
+                    Parametro = .Parameters.Add("?agenda_ruta_id", MySqlDbType.UInt24, 5)
+                    Parametro.Value = agenda_ruta_id
+                    Parametro = .Parameters.Add("?punto_interes_id", MySqlDbType.UInt32, 10)
+                    Parametro.Value = punto_interes_id
                     .ExecuteNonQuery()
                     If _tran Is Nothing Then
                         Tr.Commit()

@@ -157,7 +157,7 @@ Public Class servicio
 #End Region
 #Region "Metodo Insert"
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Int32
-        Dim Fecha As MySqlParameter = New MySqlParameter
+        Dim Parametro As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using dbCmd As MySqlCommand = New MySqlCommand
             ' The connection is opened here if needed but is never closed, so closing it is the
@@ -171,8 +171,8 @@ Public Class servicio
             dbCmd.Connection = _Conexion
             Try
                 dbCmd.CommandText = "INSERT INTO servicio (nombre) VALUES (?nombre)"
-                Fecha = dbCmd.Parameters.Add("?nombre", MySqlDbType.VarChar, 150)
-                Fecha.Value = nombre
+                Parametro = dbCmd.Parameters.Add("?nombre", MySqlDbType.VarChar, 150)
+                Parametro.Value = nombre
                 dbCmd.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()
             Catch ex As Exception
@@ -190,7 +190,7 @@ Public Class servicio
 #End Region
 #Region "Metodo Update"
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Dim Fecha As MySqlParameter = New MySqlParameter
+        Dim Parametro As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using dbCmd As MySqlCommand = New MySqlCommand
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -199,10 +199,10 @@ Public Class servicio
             dbCmd.Connection = _Conexion
             Try
                 dbCmd.CommandText = "UPDATE servicio SET nombre=?nombre WHERE id=?id"
-                Fecha = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
-                Fecha.Value = id
-                Fecha = dbCmd.Parameters.Add("?nombre", MySqlDbType.VarChar, 150)
-                Fecha.Value = nombre
+                Parametro = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
+                Parametro.Value = id
+                Parametro = dbCmd.Parameters.Add("?nombre", MySqlDbType.VarChar, 150)
+                Parametro.Value = nombre
                 dbCmd.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()
             Catch ex As Exception
@@ -216,7 +216,7 @@ Public Class servicio
 #End Region
 #Region "Metodo InsertUpdate"
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Int32
-        Dim Fecha As MySqlParameter = New MySqlParameter
+        Dim Parametro As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using dbCmd As MySqlCommand = New MySqlCommand
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -225,13 +225,13 @@ Public Class servicio
             dbCmd.Connection = _Conexion
             Try
                 dbCmd.CommandText = "INSERT INTO servicio (id,nombre) VALUES (?id,?nombre)" & vbCrLf & " ON DUPLICATE KEY UPDATE nombre=?nombre"
-                Fecha = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
+                Parametro = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
                 ' An id of 0 is sent as NULL so the server assigns a new auto-increment key. Any
                 ' other id either inserts with that key or, if the key exists, updates nombre on
                 ' that row.
-                If id = 0 Then Fecha.Value = DBNull.Value Else Fecha.Value = id
-                Fecha = dbCmd.Parameters.Add("?nombre", MySqlDbType.VarChar, 150)
-                Fecha.Value = nombre
+                If id = 0 Then Parametro.Value = DBNull.Value Else Parametro.Value = id
+                Parametro = dbCmd.Parameters.Add("?nombre", MySqlDbType.VarChar, 150)
+                Parametro.Value = nombre
                 dbCmd.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()
             Catch ex As Exception
@@ -247,7 +247,7 @@ Public Class servicio
 #End Region
 #Region "Metodo Delete"
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Dim Fecha As MySqlParameter = New MySqlParameter
+        Dim Parametro As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using dbCmd As MySqlCommand = New MySqlCommand
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -256,8 +256,8 @@ Public Class servicio
             dbCmd.Connection = _Conexion
             Try
                 dbCmd.CommandText = "DELETE FROM servicio WHERE id=?id"
-                Fecha = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
-                Fecha.Value = id
+                Parametro = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
+                Parametro.Value = id
                 dbCmd.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()
             Catch ex As Exception

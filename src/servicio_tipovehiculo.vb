@@ -246,7 +246,7 @@ Public Class servicio_tipovehiculo
 #End Region
 #Region "Metodo Insert"
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Int32
-        Dim Fecha As MySqlParameter = New MySqlParameter
+        Dim Parametro As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using dbCmd As MySqlCommand = New MySqlCommand
             ' The connection is opened here if needed but is never closed. A caller transaction
@@ -261,17 +261,17 @@ Public Class servicio_tipovehiculo
                 dbCmd.CommandText = "INSERT INTO servicio_tipovehiculo (vehiculo_tipo_id,servicio_id,odometrocambio,mesescambio) VALUES (?vehiculo_tipo_id,?servicio_id,?odometrocambio,?mesescambio)"
                 ' vehiculo_tipo_id is sent as an unsigned 16-bit value, so it must lie between 0
                 ' and 65535.
-                Fecha = dbCmd.Parameters.Add("?vehiculo_tipo_id", MySqlDbType.UInt16, 3)
-                Fecha.Value = vehiculo_tipo_id
-                Fecha = dbCmd.Parameters.Add("?servicio_id", MySqlDbType.Int32, 11)
-                Fecha.Value = servicio_id
-                Fecha = dbCmd.Parameters.Add("?odometrocambio", MySqlDbType.String, 20)
+                Parametro = dbCmd.Parameters.Add("?vehiculo_tipo_id", MySqlDbType.UInt16, 3)
+                Parametro.Value = vehiculo_tipo_id
+                Parametro = dbCmd.Parameters.Add("?servicio_id", MySqlDbType.Int32, 11)
+                Parametro.Value = servicio_id
+                Parametro = dbCmd.Parameters.Add("?odometrocambio", MySqlDbType.String, 20)
                 ' Empty odometer text is written as NULL, so an empty string is never stored in
                 ' that column.
-                If odometrocambio = "" Then Fecha.Value = DBNull.Value Else Fecha.Value = odometrocambio
-                Fecha = dbCmd.Parameters.Add("?mesescambio", MySqlDbType.Int32, 4)
+                If odometrocambio = "" Then Parametro.Value = DBNull.Value Else Parametro.Value = odometrocambio
+                Parametro = dbCmd.Parameters.Add("?mesescambio", MySqlDbType.Int32, 4)
                 ' Zero months is written as NULL, so an interval of 0 cannot be stored as 0.
-                If mesescambio = 0 Then Fecha.Value = DBNull.Value Else Fecha.Value = mesescambio
+                If mesescambio = 0 Then Parametro.Value = DBNull.Value Else Parametro.Value = mesescambio
                 dbCmd.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()
             Catch ex As Exception
@@ -289,7 +289,7 @@ Public Class servicio_tipovehiculo
 #End Region
 #Region "Metodo Update"
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Dim Fecha As MySqlParameter = New MySqlParameter
+        Dim Parametro As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using dbCmd As MySqlCommand = New MySqlCommand
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -299,16 +299,16 @@ Public Class servicio_tipovehiculo
             Try
                 dbCmd.CommandText = "UPDATE servicio_tipovehiculo SET vehiculo_tipo_id=?vehiculo_tipo_id,servicio_id=?servicio_id,odometrocambio=?odometrocambio,mesescambio=?mesescambio WHERE id=?id"
                 ' Parameters are matched by name, so their order need not follow the SQL text.
-                Fecha = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
-                Fecha.Value = id
-                Fecha = dbCmd.Parameters.Add("?vehiculo_tipo_id", MySqlDbType.UInt16, 3)
-                Fecha.Value = vehiculo_tipo_id
-                Fecha = dbCmd.Parameters.Add("?servicio_id", MySqlDbType.Int32, 11)
-                Fecha.Value = servicio_id
-                Fecha = dbCmd.Parameters.Add("?odometrocambio", MySqlDbType.String, 20)
-                If odometrocambio = "" Then Fecha.Value = DBNull.Value Else Fecha.Value = odometrocambio
-                Fecha = dbCmd.Parameters.Add("?mesescambio", MySqlDbType.Int32, 4)
-                If mesescambio = 0 Then Fecha.Value = DBNull.Value Else Fecha.Value = mesescambio
+                Parametro = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
+                Parametro.Value = id
+                Parametro = dbCmd.Parameters.Add("?vehiculo_tipo_id", MySqlDbType.UInt16, 3)
+                Parametro.Value = vehiculo_tipo_id
+                Parametro = dbCmd.Parameters.Add("?servicio_id", MySqlDbType.Int32, 11)
+                Parametro.Value = servicio_id
+                Parametro = dbCmd.Parameters.Add("?odometrocambio", MySqlDbType.String, 20)
+                If odometrocambio = "" Then Parametro.Value = DBNull.Value Else Parametro.Value = odometrocambio
+                Parametro = dbCmd.Parameters.Add("?mesescambio", MySqlDbType.Int32, 4)
+                If mesescambio = 0 Then Parametro.Value = DBNull.Value Else Parametro.Value = mesescambio
                 dbCmd.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()
             Catch ex As Exception
@@ -322,7 +322,7 @@ Public Class servicio_tipovehiculo
 #End Region
 #Region "Metodo InsertUpdate"
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Int32
-        Dim Fecha As MySqlParameter = New MySqlParameter
+        Dim Parametro As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using dbCmd As MySqlCommand = New MySqlCommand
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -331,18 +331,18 @@ Public Class servicio_tipovehiculo
             dbCmd.Connection = _Conexion
             Try
                 dbCmd.CommandText = "INSERT INTO servicio_tipovehiculo (id,vehiculo_tipo_id,servicio_id,odometrocambio,mesescambio) VALUES (?id,?vehiculo_tipo_id,?servicio_id,?odometrocambio,?mesescambio)" & vbCrLf & " ON DUPLICATE KEY UPDATE vehiculo_tipo_id=?vehiculo_tipo_id,servicio_id=?servicio_id,odometrocambio=?odometrocambio,mesescambio=?mesescambio"
-                Fecha = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
+                Parametro = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
                 ' An id of 0 is sent as NULL so the server assigns a new key. Any other id either
                 ' inserts with that key or overwrites all four data columns of the existing row.
-                If id = 0 Then Fecha.Value = DBNull.Value Else Fecha.Value = id
-                Fecha = dbCmd.Parameters.Add("?vehiculo_tipo_id", MySqlDbType.UInt16, 3)
-                Fecha.Value = vehiculo_tipo_id
-                Fecha = dbCmd.Parameters.Add("?servicio_id", MySqlDbType.Int32, 11)
-                Fecha.Value = servicio_id
-                Fecha = dbCmd.Parameters.Add("?odometrocambio", MySqlDbType.String, 20)
-                If odometrocambio = "" Then Fecha.Value = DBNull.Value Else Fecha.Value = odometrocambio
-                Fecha = dbCmd.Parameters.Add("?mesescambio", MySqlDbType.Int32, 4)
-                If mesescambio = 0 Then Fecha.Value = DBNull.Value Else Fecha.Value = mesescambio
+                If id = 0 Then Parametro.Value = DBNull.Value Else Parametro.Value = id
+                Parametro = dbCmd.Parameters.Add("?vehiculo_tipo_id", MySqlDbType.UInt16, 3)
+                Parametro.Value = vehiculo_tipo_id
+                Parametro = dbCmd.Parameters.Add("?servicio_id", MySqlDbType.Int32, 11)
+                Parametro.Value = servicio_id
+                Parametro = dbCmd.Parameters.Add("?odometrocambio", MySqlDbType.String, 20)
+                If odometrocambio = "" Then Parametro.Value = DBNull.Value Else Parametro.Value = odometrocambio
+                Parametro = dbCmd.Parameters.Add("?mesescambio", MySqlDbType.Int32, 4)
+                If mesescambio = 0 Then Parametro.Value = DBNull.Value Else Parametro.Value = mesescambio
                 dbCmd.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()
             Catch ex As Exception
@@ -358,7 +358,7 @@ Public Class servicio_tipovehiculo
 #End Region
 #Region "Metodo Delete"
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Dim Fecha As MySqlParameter = New MySqlParameter
+        Dim Parametro As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using dbCmd As MySqlCommand = New MySqlCommand
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
@@ -367,8 +367,8 @@ Public Class servicio_tipovehiculo
             dbCmd.Connection = _Conexion
             Try
                 dbCmd.CommandText = "DELETE FROM servicio_tipovehiculo WHERE id=?id"
-                Fecha = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
-                Fecha.Value = id
+                Parametro = dbCmd.Parameters.Add("?id", MySqlDbType.Int32, 11)
+                Parametro.Value = id
                 dbCmd.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()
             Catch ex As Exception
