@@ -285,7 +285,7 @@ Public Class sf_guard_forgot_password
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
 
         Dim par As New MySqlParameter
-        Dim transcc As MySqlTransaction
+        Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
             ' The connection is opened if needed and left open afterwards; closing it is up to the
             ' caller.
@@ -294,13 +294,13 @@ Public Class sf_guard_forgot_password
             ' transaction passed in by the caller is never committed or rolled back by this
             ' method; the caller must finish it.
             If _tran Is Nothing Then
-                transcc = _Conexion.BeginTransaction()
+                tran = _Conexion.BeginTransaction()
             Else
-                transcc = _tran
+                tran = _tran
             End If
 
             With cmd
-                .Transaction = transcc
+                .Transaction = tran
                 .Connection = _Conexion
                 Try
                     .CommandText = "INSERT INTO sf_guard_forgot_password (user_id,unique_key,expires_at,created_at,updated_at) VALUES (?user_id,?unique_key,?expires_at,?created_at,?updated_at)"
@@ -320,10 +320,10 @@ Public Class sf_guard_forgot_password
 
                     .ExecuteNonQuery()
 
-                    If _tran Is Nothing Then transcc.Commit()
+                    If _tran Is Nothing Then tran.Commit()
 
                 Catch ex As Exception
-                    If _tran Is Nothing Then transcc.Rollback()
+                    If _tran Is Nothing Then tran.Rollback()
                     ' Callers receive a plain Exception carrying only the message; the original
                     ' exception type is not kept.
                     Throw New Exception(ex.Message)
@@ -346,18 +346,18 @@ Public Class sf_guard_forgot_password
     ''' <returns>Cuando la actualización ha sido Exitosa retorna True</returns>
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim par As New MySqlParameter
-        Dim transcc As MySqlTransaction
+        Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
 
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
-                transcc = _Conexion.BeginTransaction()
+                tran = _Conexion.BeginTransaction()
             Else
-                transcc = _tran
+                tran = _tran
             End If
 
             With cmd
-                .Transaction = transcc
+                .Transaction = tran
                 .Connection = _Conexion
                 Try
 
@@ -381,10 +381,10 @@ Public Class sf_guard_forgot_password
 
                     .ExecuteNonQuery()
 
-                    If _tran Is Nothing Then transcc.Commit()
+                    If _tran Is Nothing Then tran.Commit()
 
                 Catch ex As Exception
-                    If _tran Is Nothing Then transcc.Rollback()
+                    If _tran Is Nothing Then tran.Rollback()
                     Throw New Exception(ex.Message)
                 End Try
 
@@ -401,18 +401,18 @@ Public Class sf_guard_forgot_password
     ''' <returns>Retorna el ID del objeto</returns>
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim par As New MySqlParameter
-        Dim transcc As MySqlTransaction
+        Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
 
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
-                transcc = _Conexion.BeginTransaction()
+                tran = _Conexion.BeginTransaction()
             Else
-                transcc = _tran
+                tran = _tran
             End If
 
             With cmd
-                .Transaction = transcc
+                .Transaction = tran
                 .Connection = _Conexion
                 Try
 
@@ -436,10 +436,10 @@ Public Class sf_guard_forgot_password
 
                     .ExecuteNonQuery()
 
-                    If _tran Is Nothing Then transcc.Commit()
+                    If _tran Is Nothing Then tran.Commit()
 
                 Catch ex As Exception
-                    If _tran Is Nothing Then transcc.Rollback()
+                    If _tran Is Nothing Then tran.Rollback()
                     Throw New Exception(ex.Message)
                 End Try
 
@@ -459,18 +459,18 @@ Public Class sf_guard_forgot_password
     ''' <returns>Cuando la eliminación a sido Exitosa retorna True</returns>
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim par As New MySqlParameter
-        Dim transcc As MySqlTransaction
+        Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
 
             If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
 
             If _tran Is Nothing Then
-                transcc = _Conexion.BeginTransaction()
+                tran = _Conexion.BeginTransaction()
             Else
-                transcc = _tran
+                tran = _tran
             End If
             With cmd
-                .Transaction = transcc
+                .Transaction = tran
                 .Connection = _Conexion
                 Try
 
@@ -479,10 +479,10 @@ Public Class sf_guard_forgot_password
                     par.Value = id
 
                     .ExecuteNonQuery()
-                    If _tran Is Nothing Then transcc.Commit()
+                    If _tran Is Nothing Then tran.Commit()
 
                 Catch ex As Exception
-                    If _tran Is Nothing Then transcc.Rollback()
+                    If _tran Is Nothing Then tran.Rollback()
                     Throw New Exception(ex.Message)
                 End Try
 
