@@ -7,7 +7,6 @@ Imports System.Net.Mail
 Public Class enviarEmails
     Inherits ClsMain
 
-    Dim _usuario_id As Integer
     Dim _de As String
     Dim _lst_para As List(Of String)
     Dim _asunto As String
@@ -138,16 +137,12 @@ Public Class enviarEmails
     ''' Uses the alarm of the history entry and the contact of each of its alerts.
     ''' </summary>
     Public Function EnviarAlarma(ByVal ah As alarma_historial) As Boolean
-        Dim TipoAccion As String = ""
-        Dim Patente As String = ""
-        Dim Detalle As String = ""
 
 
         Dim VehiculoMarca = ah.Alarma.Equipo_vehiculo.Vehiculo.marca
 
         Dim VehiculoPatente = ah.Alarma.Equipo_vehiculo.Vehiculo.chapa
 
-        Detalle = ""
         Dim Msg As String = ""
         Msg += "Alarma Alrero " & vbNewLine
         Msg += "Vehiculo: " & VehiculoMarca & " - Patente: " & VehiculoPatente & " " + vbNewLine
